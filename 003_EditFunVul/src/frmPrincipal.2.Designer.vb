@@ -1,0 +1,54 @@
+Partial Class frmPrincipal
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ttToolTIP As System.Windows.Forms.ToolTip
+    Friend WithEvents scSeparador As System.Windows.Forms.SplitContainer
+    Friend WithEvents xplHerr As XPanderControl.XPanderList
+    Friend WithEvents ssBarraEstado As System.Windows.Forms.StatusStrip
+    Friend WithEvents xpParametros As XPanderControl.XPander
+    Friend WithEvents xpMetaDat As XPanderControl.XPander
+    Friend WithEvents ilXpander As System.Windows.Forms.ImageList
+    Friend WithEvents xpNavegar As XPanderControl.XPander
+    Friend WithEvents imIconosx32 As System.Windows.Forms.ImageList
+    Friend WithEvents cbUserID As System.Windows.Forms.CheckBox
+    Friend WithEvents tsslMensaje As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tspbProgreso As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents tsslPosX As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tsslPosY As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents btOpen As System.Windows.Forms.Button
+    Friend WithEvents btGuardar As System.Windows.Forms.Button
+    Friend WithEvents btNuevo As System.Windows.Forms.Button
+    Friend WithEvents pgMetadatos As System.Windows.Forms.PropertyGrid
+    Friend WithEvents pVisualGraf As System.Windows.Forms.Panel
+    Friend WithEvents rbVerFisica As System.Windows.Forms.RadioButton
+    Friend WithEvents rbVerHumana As System.Windows.Forms.RadioButton
+    Friend WithEvents pbCurva As System.Windows.Forms.PictureBox
+    Friend WithEvents btAntCurva As System.Windows.Forms.Button
+    Friend WithEvents btSigCurva As System.Windows.Forms.Button
+    Friend WithEvents imIconosx16 As System.Windows.Forms.ImageList
+    Friend WithEvents lbMensCurva As System.Windows.Forms.Label
+    Friend WithEvents btOkCurva As System.Windows.Forms.Button
+    Friend WithEvents btEliminar As System.Windows.Forms.Button
+    Friend WithEvents btSelFun As System.Windows.Forms.Button
+    Friend WithEvents cmsMenuEmerg As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents btAyuda As System.Windows.Forms.Button
+    Friend WithEvents tsslTipoBiblio As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents btComparar As System.Windows.Forms.Button
+    Friend WithEvents cbFantasma As System.Windows.Forms.CheckBox
+    Friend WithEvents rbVulnerHum As System.Windows.Forms.RadioButton
+    Friend WithEvents rbVulnerFis As System.Windows.Forms.RadioButton
+    Friend WithEvents tmRedCon As System.Windows.Forms.Timer
+    Friend WithEvents lbTipCalculo As System.Windows.Forms.Label
+    Friend WithEvents cbTipoCalc As System.Windows.Forms.ComboBox
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents nudPuntosCal As System.Windows.Forms.NumericUpDown
+    Friend WithEvents pnConModi As System.Windows.Forms.Panel
+    Friend WithEvents btRedo As System.Windows.Forms.Button
+    Friend WithEvents btUndo As System.Windows.Forms.Button
+    Friend WithEvents zgcGrafica As ZedGraph.ZedGraphControl
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents tbNomFunc As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents cbTipoInten As System.Windows.Forms.ComboBox
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+End Class
