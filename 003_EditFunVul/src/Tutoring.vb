@@ -3,9 +3,7 @@ Imports TutorCLASS
 Imports WELTEZO.Capra.CapraVULNTools
 Imports WELTEZO.Capra.Variables
 
-<ClassInterface(ClassInterfaceType.None), _
-Guid("3eb5faf0-6494-414e-904c-eec183f4965f"), _
-ComClass(Tutoring.ClassId, Tutoring.InterfaceId, Tutoring.EventsId)> _
+<ComClass(Tutoring.ClassId, Tutoring.InterfaceId, Tutoring.EventsId)> _
 Partial Public Class Tutoring
     Implements System.IDisposable
 

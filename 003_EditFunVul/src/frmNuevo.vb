@@ -191,6 +191,7 @@ Public Class frmNuevo
             Principal.xpParametros.Expand()
 
             Application.DoEvents()
+            IndCurva = FunVuls.Length - 1
             Principal.btOkCurva_Click(Nothing, Nothing)
         End If
         CerrarVentana()

@@ -6,25 +6,25 @@ Imports XPanderControl
 Partial Public Class frmPrincipal
     Inherits System.Windows.Forms.Form
 
-    Private Sub frmPrincipal_Activated(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub frmPrincipal_Activated(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Activated
 
         VetanaActivada = True
 
     End Sub
 
-    Private Sub frmPrincipal_AutoValidateChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub frmPrincipal_AutoValidateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.AutoValidateChanged
 
     End Sub
 
-    Private Sub frmPrincipal_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frmPrincipal_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         'Confirmación para salir del Visor
         Dim resp As Integer
         Dim mens As String = ""
 
-        ' A non-empty ArrConts alone is enough to ask before closing.
-        If ArrConts.Length > 0 Then mens = My.Resources.MultIdioma.String37
-        ' Assigned after the ArrConts check, so when Cambios is set its message replaces the other
+        ' Any open function is enough to ask before closing.
+        If FunVuls.Length > 0 Then mens = My.Resources.MultIdioma.String37
+        ' Assigned after the FunVuls check, so when Cambios is set its message replaces the other
         ' one.
         If Cambios Then mens = My.Resources.MultIdioma.String38
         ' With no message the form closes without asking.

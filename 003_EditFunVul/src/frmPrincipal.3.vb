@@ -1,13 +1,13 @@
 Partial Public Class frmPrincipal
     Inherits System.Windows.Forms.Form
 
-    Private Sub frmPrincipal_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmPrincipal_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim strArg As String = Command()
         Dim frmWELL As New frmWelcome()
         Dim i As Integer
         Dim PosDelY As Integer = 10
         Dim Tmonitor As Single
-        Tmonitor = CSng(Timer)
+        Tmonitor = CSng(DateAndTime.Timer)
         frmWELL.Show((Me))
         System.Windows.Forms.Application.DoEvents()
         hpAyuda.HelpNamespace = NombreDIR(Application.ExecutablePath) & "\Help CAPRA-Vulner.chm"
@@ -62,6 +62,11 @@ Partial Public Class frmPrincipal
         pnFondoGraf.SendToBack()
 
         Principal = Me
+        winNUEVO = New frmNuevo()
+        winABRIR = New frmAbrir()
+        winAYUDA = New frmAyuda()
+        winUSERID = New frmUserID()
+        winGUARDAR = New frmGuardar()
         pbCurva.Image = New Bitmap(pbCurva.Width, pbCurva.Height, Imaging.PixelFormat.Format24bppRgb)
         For i = 0 To pBotones.Controls.Count - 1
             AddHandler pBotones.Controls(i).GotFocus, AddressOf Boton_GotFocus
@@ -102,7 +107,7 @@ Partial Public Class frmPrincipal
         zgcGrafica.ZoomButtons = Windows.Forms.MouseButtons.None
         zgcGrafica.ZoomModifierKeys = Keys.None
 
-        TutorOBJ = New WELTEZO_GESTOR.Tutoring
+        TutorOBJ = New Tutoring
         CrearControlesEdicion()
         ''cbTipoInten
 
@@ -150,7 +155,7 @@ Partial Public Class frmPrincipal
         If InStr(UCase(strArg), "/NOLOGO") <= 0 Then 'no mostrar logo
             ' Keeps the splash window up for at least 3 seconds. Timer counts seconds since
             ' midnight, so if it wraps, the absolute difference becomes large and the wait ends.
-            Do While Math.Abs(Tmonitor - Timer) < 3
+            Do While Math.Abs(Tmonitor - DateAndTime.Timer) < 3
                 System.Windows.Forms.Application.DoEvents()
             Loop
         End If
@@ -265,6 +270,7 @@ Partial Public Class frmPrincipal
                 ' IntentarConex uses them.
                 CAPRAVul.CalcVul.DB_Pass = PassUser
                 CAPRAVul.CalcVul.DB_User = UserUser
+                TipoConex = True
                 If Not My.Computer.Network.IsAvailable Then
                     tsslMensaje.Text = My.Resources.MultIdioma.String40
                     ' On failure the credentials are cleared. Unchecking the toggle runs this
@@ -284,6 +290,7 @@ Partial Public Class frmPrincipal
                 End If
             End If
         Else
+            TipoConex = False
             cbUserID.FlatStyle = FlatStyle.Standard
             cbUserID.BackColor = Color.FromKnownColor(KnownColor.ButtonHighlight)
         End If
@@ -307,7 +314,7 @@ Partial Public Class frmPrincipal
         End Try
     End Function
 
-    Private Sub frmPrincipal_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub frmPrincipal_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' The status label takes the width left after the other status items and a 120 px margin.
         tsslMensaje.Width = Me.Width - (tsslPosX.Width + tsslPosY.Width + tspbProgreso.Width + 120)
         pbCubreProg.Height = tspbProgreso.Height + 5

@@ -3,7 +3,7 @@ Imports WELTEZO.HazardGrid
 Partial Class frmPrincipal
     Inherits System.Windows.Forms.Form
 
-    Public Sub btNuevo_Click(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Public Sub btNuevo_Click(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btNuevo.MouseClick
         Dim boxGUARDA As Rectangle
         Dim topEnPantalla As Int32
         Dim leftEnPantalla As Int32
@@ -288,7 +288,7 @@ Partial Class frmPrincipal
         Dim NuevoMenu As ToolStripMenuItem
         Dim TituloFun As String
 
-        If FunVuls.Length = 0 Then Exit Sub
+        If FunVuls.Length = 0 Or CurvaEdit < 0 Then Exit Sub
         cmsMenuEmerg.Items.Clear()
         For cuenta = 0 To FunVuls.Length - 1
             ' Only curves with the same intensity units as the edited curve are offered for

@@ -480,7 +480,7 @@ GoManual:               For i = 0 To TmpPg.Parameters.Count - 1
             If Cambios(0) Then
                 ' The directory is kept and only the file name is replaced. The name comparison
                 ' ignores case and surrounding spaces.
-                TmpVul.FileName = NombreDIR(TmpVul.FileName) & "\" & tbNomFunc.Text
+                TmpVul.FileName = Mid(TmpVul.FileName, 1, InStrRev(TmpVul.FileName, "\")) & tbNomFunc.Text
             End If
 
             'Visualiza mensajes de error

@@ -2,7 +2,6 @@ Imports System.Resources
 Partial Public Class frmPrincipal
     Inherits System.Windows.Forms.Form
 
-    Public Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Short
 
 #Region "Manejo de Undo/Redo"
     ''' <summary>

@@ -91,8 +91,8 @@ Partial Public Class frmPrincipal
     ''' ArrUndos also starts as Nothing, and PosUndos starts at 0 while the array is still
     ''' unallocated. Any code that indexes with PosUndos must allow for both.
     ''' </summary>
-    Dim ArrUndos() As TipUndo               'Tiene la informacion categorizada para realizar los Redos y los Undos
-    Dim PosUndos As Integer                 'Tiene la posicion de lo último guardando en los Redos y los Undos
+    Dim ArrUndos(-1) As TipUndo               'Tiene la informacion categorizada para realizar los Redos y los Undos
+    Dim PosUndos As Integer = -1               'Tiene la posicion de lo último guardando en los Redos y los Undos
     ''' <summary>
     ''' Both flags start as False until code sets them.
     ''' </summary>
@@ -101,7 +101,7 @@ Partial Public Class frmPrincipal
     '------------------------------------------------------------------------------
 
     'Sección de variables del formulario------------------------------------------
-    Private ArrConts() As ContVar       'Almacena los contadores para cada curva
+    Private ArrConts(-1) As ContVar       'Almacena los contadores para cada curva
     Private TotParControl As Integer    'Indica el total de parametros en el control
     Private ActualControles As Boolean  'Indica que está actualizando el valor de los controles
     Private NuevoValor As Boolean       'Indica que se esta asignando un nuevo valor al control

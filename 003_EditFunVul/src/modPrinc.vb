@@ -340,10 +340,10 @@ Module modPrinc
     End Function
 
     Public Sub Retardo(ByRef Tiempo As Single, Optional ByRef Eventos As Boolean = False)
-        Dim Inicio As Single = CSng(Timer)
+        Dim Inicio As Single = CSng(DateAndTime.Timer)
         ' Timer counts seconds since midnight, so a wait that spans midnight ends early. With
         ' Eventos set, messages are pumped during the busy wait.
-        Do While Math.Abs(Timer - Inicio) < Tiempo
+        Do While Math.Abs(DateAndTime.Timer - Inicio) < Tiempo
             If Eventos Then Application.DoEvents()
         Loop
     End Sub

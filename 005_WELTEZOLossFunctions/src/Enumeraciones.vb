@@ -1,6 +1,7 @@
 <CLSCompliant(True)>
 Public Enum ClaseDePerdida As Integer
     Total = 1
+    Fisica = 1
     Retenida = 2
     Humana = 3
 End Enum
@@ -9,4 +10,5 @@ End Enum
 Public Enum Criterio As Integer
     MayorPerdida = 1
     MayorPerdidaFrecuencia = 2
+    VaR = 3
 End Enum

@@ -310,7 +310,7 @@ End Class
         For edif As Integer = 1 To newEsc.NumEdificios
             ' newEsc must not have more buildings than this object. This loop must run before
             ' EliminarEPEdificio at the end, which cancels the building premiums of newEsc.
-            Me.mvarPrimaEdificio(edif) += newEsc.PrimaEdificio(edif) * newEsc.Frecuencia
+            Me.mvarPrimaEdificio(edif) += newEsc.EPEdificio(edif) * newEsc.Frecuencia
         Next
 
         ' PRIMAS POR CAPAS

@@ -2,7 +2,7 @@ Imports System.Xml.Serialization
 ''' <summary>
 ''' Estructura de un parámetro de intensidad individual
 ''' </summary>
-<CLSCompliant(True)> _
+<Serializable(), CLSCompliant(True)> _
 Public Structure MDIntensidades
     ''' <summary>
     ''' Descripción del parámetro de intensidad

@@ -361,7 +361,7 @@ Public Class MetaDatosCAPRA
     Public Shared Function StringToDate(ByVal nuestraFecha As String) As Date
         Dim resultado As Boolean
         Dim fecha As Date
-        resultado = Date.TryParse(nuestraFecha, fecha)
+        resultado = Date.TryParseExact(nuestraFecha, "dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, fecha) OrElse Date.TryParse(nuestraFecha, fecha)
         If resultado Then
             Return fecha
         Else

@@ -1,8 +1,12 @@
 <CLSCompliantAttribute(True)> _
 Public Enum TiposPoliza
+    NINGUNA = 0
     Independientes = 1
     SemiAgrupadas
     Agrupadas
+    RIESGO_UNICO
+    AGREGADO_ANUAL
+    Generica
 End Enum
 
 <CLSCompliantAttribute(True)> _

@@ -770,6 +770,7 @@ End Class
 <CLSCompliantAttribute(True)> _
 Public Enum QuienPaga As Integer
     Cliente = 1
+    Entidad = 1
     Asegurador = 2
     ReAsegurador = 3
 End Enum
