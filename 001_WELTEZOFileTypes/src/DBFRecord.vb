@@ -55,7 +55,17 @@ Public Class DBFRecord
     ReDim mvarValor(NumCampos)
   End Sub
 
+  Public Sub New()
+    Me.New(True, 0)
+  End Sub
+
 #End Region
+
+  Public ReadOnly Property Item(ByVal i As Integer) As Object
+    Get
+      Return Valor(i)
+    End Get
+  End Property
 
   ''' <summary>Copia los valores de otro registro en el actual</summary>
   ''' <param name="newRec">Registro con iguales valores</param>

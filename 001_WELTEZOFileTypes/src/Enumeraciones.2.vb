@@ -3,6 +3,18 @@ Public Enum TipoInterpolacion
       LowerBounds = 1
       [Closest] = 2
       BiCuadratic = 3
+      Bicubica = 1
+      NearestNeightbor = 1
+      nepVecino = 1
+      UpperBounds = 2
+      VecinoMasCercano = 2
+      MinCurvVoronoi = 2
+      PromInv = 2
+      LinInterp = 3
+      Bilineal = 3
+      BiLinear = 3
+      BILINEAL_CANTO_VIVO = 3
+      Exacta = 4
 End Enum
   ''' <summary>
   ''' Values are the shapefile shape type codes; the gaps belong to that numbering, so do not
@@ -12,6 +24,7 @@ End Enum
   Public Enum TiposShape
       [NullShape] = 0
       [Point] = 1
+      Punto = 1
       [PolyLine] = 3
       [Polygon] = 5
       [MultiPoint] = 8
@@ -52,4 +65,13 @@ End Enum
   GRNDouble = 9
   ''' <remarks>Custom grid, long format</remarks>
   GRNLong = 10
+  BinarioByte = 6
+  BinarioShort = 7
+  BinarioInteger = 8
+  BinarioDouble = 9
+  BinarioLong = 10
+  Surfer_6 = 1
+  Surfer6Bin = 1
+  GRN2 = 1
+  AMEParametrico = 1
 End Enum

@@ -13,6 +13,12 @@ Public Module Enumeraciones
     TipoSingle
     TipoDouble
     TipoLong
+    TipoEntero = TipoSingle
+    Continua = TipoDouble
+    Functional = TipoDouble
+    TypeDEMX = TipoDouble
+    Paramétrica = TipoDouble
+    GrillaGRN = TipoSingle
   End Enum
 
   ''' <summary>

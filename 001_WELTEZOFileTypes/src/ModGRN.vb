@@ -64,6 +64,10 @@ Public Class ModGRN
     ''' </summary>
     ''' <param name="newType"></param>
     ''' <remarks></remarks>
+    Public Sub New()
+        Me.New(TipoVariable.TipoSingle)
+    End Sub
+
     Public Sub New(newType As TipoVariable)
         'Inicia la dimension del grid a su dimension actual: 0! porque los índices de las matrices se inician a cero
         mvarHeader = New GridHeader

@@ -45,6 +45,12 @@ Imports WELTEZO.FileTypes.Enumeraciones
     ''' <remarks></remarks>
     Public Shared Event Avance(ByVal avanceEnPorc As Double)
 
+    Public Enum nCrisisShp
+        POLYGON = 5
+        POLYGON25D = 15
+        POLYGONM = 25
+    End Enum
+
     ''' <summary>
     ''' No file is open until OpenRead, OpenReadWrite or OpenCreate is called. Until then
     ''' NumCampos is 0.

@@ -149,6 +149,12 @@ Imports System.Net
       End Get
    End Property
 
+   ReadOnly Property Part(ByVal n As Int32) As Int32
+      Get
+         Return NumPointsOfPart(n)
+      End Get
+   End Property
+
    ''' <summary>
    ''' True si el registro tiene coordenada M
    ''' </summary>

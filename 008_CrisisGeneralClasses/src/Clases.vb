@@ -2619,7 +2619,7 @@ SeAcabo:
                     Input(How, Estado)
                     Input(How, P1.x)
                     Input(How, P1.y)
-                    D1 = New DatoCiudad(P1, Estado, Ciudad)
+                    D1 = New DatoCiudad(P1, Ciudad, Estado)
                     Me.AddSitio(D1)
                 Next I
 

@@ -409,7 +409,7 @@ Public Class HazardModel
     ''' </summary>
     Public Function GeneraRegionesTriangularesNuevo(ByVal nMagCal As Integer) As Clases.EscenarioSismico()
 
-        Dim IR As Integer, MU As Double, M0 As Double, AREATOT As Double
+        Dim IR As Integer, MU As Double, M0 As Double, AREATOT As Double, NM As Integer
         Dim NESTRI As Integer, NTOT As Integer
         Dim I1 As Integer, I2 As Integer, NTRI1 As Integer
         Dim EST(0) As Clases.EscenarioSismico
@@ -527,8 +527,8 @@ Public Class HazardModel
                         EST(NTOT + NTRI1).RegTri = New Clases.RegionSismo(3, 0)
                         EST(NTOT + NTRI1).RegTri.Iguala(Me.Reg(IR))
                         EST(NTOT + NTRI1).RegTri.Vertices.Clear()
-                        ReDim EST(NTOT + NTRI1).RegTri.Tri(0 To 1)
-                        ReDim EST(NTOT + NTRI1).RegTri.TriKN(0 To 1)
+                        ReDim Preserve EST(NTOT + NTRI1).RegTri.Tri(0 To 1)
+                        ReDim Preserve EST(NTOT + NTRI1).RegTri.TriKN(0 To 1)
                         Select Case Me.Reg(IR).TipoFuente
                             Case TipoSource.Area
                                 EST(NTOT + NTRI1).Foco.Centroide = tris(I2).Centroide
@@ -1251,7 +1251,7 @@ Public Class HazardModel
                     Modat.NombreModelo = Name
                     M1 = LineInput(K)
                     NDAT = Descifra(M1, da)
-                    Modat.TipoBuiltIn = CShort(da(1)) : N = ModeloAtenuacion.MODBI(Modat.TipoBuiltIn).NumParametros()
+                    Modat.TipoBuiltIn = CShort(da(1)) : ModeloAtenuacion.MODBI(Modat.TipoBuiltIn).Initialize(Modat.TipoBuiltIn) : N = ModeloAtenuacion.MODBI(Modat.TipoBuiltIn).NumParametros
                     For J = 1 To N
                         Modat.Parametros(J) = CDbl(da(J + 1))
                     Next

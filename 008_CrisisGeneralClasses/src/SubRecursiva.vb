@@ -33,7 +33,7 @@ Public Class SubRecursiva
                 ' distance.
                 PAux = New PointType(P.x, P.y, Sitio.z)
                 Dim1 = (Sitio - PAux).Magnitud
-                AddFoco(New ParamJB(Plano, P, Dim1, Dist, 0, Dim2))
+                AddFoco(New ParamJB(Plano, P, Dim1, Dist, 0, Dim2 * Dim2))
             End If
         Else
             Junk = T.DivideEn4

@@ -1,0 +1,2 @@
+' Assembly attributes of Crisis.Geometry.
+<Assembly: CLSCompliant(True)>
