@@ -484,7 +484,7 @@ Imports System.Net
       Suma = 0
 
       Select Case ShapeType
-         Case TiposShape.Polygon, TiposShape.PolygonZ
+         Case TiposShape.PolyLine, TiposShape.PolyLineZ
             For Parte = 1 To NumParts
                Inicio = 1
                FinJ = Me.NumPointsOfPart(Parte) - 1

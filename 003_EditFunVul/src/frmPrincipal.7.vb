@@ -131,7 +131,7 @@ Partial Public Class frmPrincipal
             End If
 
             'Comparación los parametros de calculo
-            If TmpFun.Metodo <> WELTEZO.Capra.TipoMetodoVul.Puntos_manuales Then
+            If TmpFun.Metodo <> WELTEZO.Capra.TipoMetodoVul.By_points Then
 
                 For i = 0 To TmpFun.ParmCalVal.Length - 1
 
@@ -243,8 +243,8 @@ Partial Public Class frmPrincipal
 
                 Next
 
-                If cbTipoCalc.SelectedIndex = WELTEZO.Capra.TipoMetodoVul.Puntos_manuales Then
-                    TmpPg.Method = WELTEZO.Capra.TipoMetodoVul.Puntos_manuales
+                If cbTipoCalc.SelectedIndex = WELTEZO.Capra.TipoMetodoVul.By_points Then
+                    TmpPg.Method = WELTEZO.Capra.TipoMetodoVul.By_points
 
                     ' If the grid does not match the curve, it is refilled from the curve so the
                     ' read-back below cannot run past the grid.
@@ -291,13 +291,13 @@ Partial Public Class frmPrincipal
                     'End of - tipo de intensidad y tipo de unidad en el momento que se cambia a método CAPRA
 
                     'Tipo de intensidad
-                    If TmpVul.MetaData.IntensityType = WELTEZO.Capra.TipoIntensidad.Desconocido Then
+                    If TmpVul.MetaData.IntensityType = WELTEZO.Capra.TipoIntensidad.Empty Then
                         ' Type and units are only filled in when unknown. Real conversions happen
                         ' in the Cambios(1) and Cambios(2) blocks further down.
                         TmpVul.MetaData.IntensityType = cbTipoInten.SelectedIndex
                     End If
                     'Tipo de unidad
-                    If TmpVul.MetaData.IntensityUnits = WELTEZO.Capra.TipoUnidad.Desconocido Then
+                    If TmpVul.MetaData.IntensityUnits = WELTEZO.Capra.TipoUnidad.Empty Then
                         TmpVul.MetaData.IntensityUnits = cbUniInten.SelectedIndex
                     End If
 
@@ -414,11 +414,11 @@ GoManual:               For i = 0 To TmpPg.Parameters.Count - 1
                     ' en la creación del  metodo CAPRA no es necesario consultar estos parametros ya que los adquiere
                     ' el objeto: "Vulnerabilidad a funciones"
                     'tipoIntensidad
-                    If TmpVul.MetaData.IntensityType = WELTEZO.Capra.TipoIntensidad.Desconocido Then
+                    If TmpVul.MetaData.IntensityType = WELTEZO.Capra.TipoIntensidad.Empty Then
                         TmpVul.MetaData.IntensityType = cbTipoInten.SelectedIndex
                     End If
                     'Tipo de unidad
-                    If TmpVul.MetaData.IntensityUnits = WELTEZO.Capra.TipoUnidad.Desconocido Then
+                    If TmpVul.MetaData.IntensityUnits = WELTEZO.Capra.TipoUnidad.Empty Then
                         TmpVul.MetaData.IntensityUnits = cbUniInten.SelectedIndex
                     End If
                     'End of-Tipo de unidad
@@ -613,7 +613,7 @@ GoManual:               For i = 0 To TmpPg.Parameters.Count - 1
         ' For computed methods the group is replaced by the method's template, and the stored
         ' values are copied in by index. ParmCalVal must then have at least as many entries as the
         ' template. A manual-points group only gets its Method set.
-        If FunUnd.Humana.Metodo <> WELTEZO.Capra.TipoMetodoVul.Puntos_manuales Then
+        If FunUnd.Humana.Metodo <> WELTEZO.Capra.TipoMetodoVul.By_points Then
 
             Undo2VulnerabilityItem.MetaData.HumanParameters = Change_method(FunUnd.Humana.Metodo)
 
@@ -631,7 +631,7 @@ GoManual:               For i = 0 To TmpPg.Parameters.Count - 1
 
         Undo2VulnerabilityItem.MetaData.PhysicalParameters.Method = FunUnd.Fisica.Metodo
 
-        If FunUnd.Fisica.Metodo <> WELTEZO.Capra.TipoMetodoVul.Puntos_manuales Then
+        If FunUnd.Fisica.Metodo <> WELTEZO.Capra.TipoMetodoVul.By_points Then
 
             Undo2VulnerabilityItem.MetaData.PhysicalParameters = Change_method(FunUnd.Fisica.Metodo)
 

@@ -28,11 +28,13 @@ Public MustInherit Class AMEGeneral
     Protected mvarNumMoments As Integer = 0
     Protected mvarNumScenarios As Integer = 0
     Protected mvarRandomType As TipoDistribucion
-    Protected mvarMetaDatos As New MetaDatosCAPRA
+    Protected mvarMetaDatos As New MetadatosCAPRA.MetaDatosCAPRA
     Protected mvarNombreEscenarios() As String
     Protected mvarFrecuencias() As Double
     Protected mvarFileName As String = ""
     Protected mvarCurrentScenarioNumber As Integer = 0
+    Protected mvarFs As System.IO.FileStream
+    Protected mvarPointers() As Long
     Public MustOverride Function GetIntensidad(ByVal NumScenario As Integer, ByVal NumInt As Integer, ByVal NumMoment As Integer, ByVal Posicion As PointType, ByVal Argumentos As Double()) As Double Implements IAMEGeneral.GetIntensidad
 
     Private mvarActive As Boolean = True
@@ -69,7 +71,7 @@ Public MustInherit Class AMEGeneral
             Return mvarHazardType
         End Get
     End Property
-    Public ReadOnly Property Metadata() As MetaDatosCAPRA Implements IAMEGeneral.Metadata
+    Public ReadOnly Property Metadata() As MetadatosCAPRA.MetaDatosCAPRA Implements IAMEGeneral.Metadata
         Get
             Return mvarMetaDatos
         End Get
@@ -130,7 +132,7 @@ Public MustInherit Class AMEGeneral
             End If
         End Get
     End Property
-    Public ReadOnly Property ScenarioName(ByVal index As Integer) As String
+    Public ReadOnly Property ScenarioName(ByVal index As Integer) As String Implements IAMEGeneral.ScenarioName
         Get
             If index > 0 And index <= mvarNumScenarios Then
                 Return mvarNombreEscenarios(index)

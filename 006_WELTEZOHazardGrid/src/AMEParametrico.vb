@@ -9,6 +9,8 @@ Imports WELTEZO.FileTypes
 Public Class AMEParametrico
     Inherits AMEGeneral
     Implements IAME
+    Private Atenua As DatosExtraParametrico
+    Private mvarEscPar As EscenarioParametrico
 
     Public Sub New(ByVal newMetadatos As MetadatosCAPRA.MetaDatosCAPRA, ByVal Atmod() As Attenuation.Attenuation.ModeloAtenuacion, ByVal Periodos() As Double)
         MyBase.New()
@@ -207,7 +209,7 @@ Public Class AMEParametrico
         End Get
     End Property
 
-    Public Sub Close()
+    Public Sub Close() Implements IAMEParticular.Close
         If Not mvarFs Is Nothing Then
             ' Only a stream opened by OpenWrite can write, so a file opened by OpenRead is closed
             ' without touching its header.
@@ -223,6 +225,7 @@ Public Class AMEParametrico
             mvarFs.Close()
         End If
         mvarFileName = ""
+        mvarCurrentScenarioNumber = 0
         mvarEscPar.Close()
         ReDim mvarPointers(-1)
         mvarNumScenarios = 0

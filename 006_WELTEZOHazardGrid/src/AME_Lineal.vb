@@ -38,7 +38,7 @@ Public Class AMELineal
                    ByVal numMom As Int32, _
                    ByVal newHazard As TipoAmenaza, _
                    ByVal newRandomType As RandomFunctions.TipoDistribucion, _
-                   ByVal newMetadata As MetaDatosCAPRA)
+                   ByVal newMetadata As MetadatosCAPRA.MetaDatosCAPRA)
 
 
         mvarNumIntensities = numInt
@@ -173,7 +173,7 @@ Public Class AMELineal
         mvarEscLin.GetLengthNextScenario(mvarFs)
     End Function
 
-    Public Sub Close()
+    Public Sub Close() Implements IAMEParticular.Close
 
 
         If mvarFs IsNot Nothing Then
@@ -191,6 +191,7 @@ Public Class AMELineal
         End If
 
         mvarFileName = ""
+        mvarCurrentScenarioNumber = 0
 
         ReDim mvarNombreEscenarios(0)
         ReDim mvarFrecuencias(0)
@@ -199,7 +200,7 @@ Public Class AMELineal
         mvarEscLin.Close()
     End Sub
 
-    Public Function OpenRead(ByVal Archivo As String) As Boolean
+    Public Function OpenRead(ByVal Archivo As String) As Boolean Implements IAME.OpenRead
         Dim i As Int32, longEscenario As Int64
 
         If System.IO.File.Exists(Archivo) = False Then
@@ -256,7 +257,7 @@ Public Class AMELineal
     End Function
 
 
-    ReadOnly Property CurrentScenario As Object
+    ReadOnly Property CurrentScenario As Object Implements IAME.CurrentScenario
 
         Get
             Return mvarEscLin
@@ -482,7 +483,7 @@ Public Class AMELineal
         rutames = My.Application.Info.DirectoryPath & "\temporal.ame"
         ' In this file each return period is stored as one intensity index with a single
         ' moment.
-        ame = New AMELineal((NumPeriods), 1, Me.mvarHazardType, Me.mvarRandomType, New MetaDatosCAPRA)
+        ame = New AMELineal((NumPeriods), 1, Me.mvarHazardType, Me.mvarRandomType, New MetadatosCAPRA.MetaDatosCAPRA)
         ame.OpenWrite(rutames)
 
         NewScenario = New EscenarioLineal(XX, YY, Grid3d, numPuntosPorSeccion, 1, "Name")
@@ -591,7 +592,7 @@ Partial Public Class AMENormal
                    ByVal numMom As Integer, _
                    ByVal newRandomType As RandomFunctions.TipoDistribucion, _
                    ByVal newVariableType As TipoVariable, _
-                   ByVal newMetadatos As MetaDatosCAPRA)
+                   ByVal newMetadatos As MetadatosCAPRA.MetaDatosCAPRA)
 
         Me.mvarHazardType = newHazardType
         Me.mvarNumIntensities = numInt
@@ -740,7 +741,7 @@ Partial Public Class AMENormal
     End Property
 
 
-    Public Function OpenRead(ByVal Archivo As String) As Boolean
+    Public Function OpenRead(ByVal Archivo As String) As Boolean Implements IAME.OpenRead
         Dim i As Int32
         Dim longEscenario As Int64
         Dim br As System.IO.BinaryReader
@@ -799,13 +800,13 @@ Partial Public Class AMENormal
 
     End Function
 
-    ReadOnly Property CurrentScenario As Object
+    ReadOnly Property CurrentScenario As Object Implements IAME.CurrentScenario
         Get
             Return mvarScenario
         End Get
     End Property
 
-    Public Sub Close()
+    Public Sub Close() Implements IAMEParticular.Close
         If mvarFs IsNot Nothing Then
 
             If mvarFs.CanWrite Then
@@ -821,6 +822,7 @@ Partial Public Class AMENormal
         End If
 
         mvarFileName = ""
+        mvarCurrentScenarioNumber = 0
         mvarScenario.Close()
         ' The arrays shrink to a single unused slot. They are rebuilt by the next OpenRead.
         ReDim mvarNombreEscenarios(0)

@@ -59,7 +59,7 @@ Partial Public Class HazardGridAntiguo
     Private mvarPeriodo() As Double  'Periodos de las intensidades
     Private mvarSismoPar As New SismoParametrico
 
-    Public MetaDatos As New MetaDatosCAPRA
+    Public MetaDatos As New MetadatosCAPRA.MetaDatosCAPRA
 
 
     Public ReadOnly Property Modo() As TipoAME
@@ -334,7 +334,7 @@ Faltan_Grids:
     ''' outer loop and moments in the inner one, which is the order ReadScenario reads them in.
     ''' </summary>
     Public Sub OpenWrite(ByVal Archivo As String, ByVal newVariableType As WELTEZO.FileTypes.Enumeraciones.TipoVariable, ByVal newHazardtype As TipoAmenaza, ByVal newRandomType As WELTEZO.RandomFunctions.TipoDistribucion, _
-        ByVal newNumIntenisities As Integer, ByVal newNumScenarios As Integer, ByVal newNumMoments As Integer, ByVal newFrec As Double(), ByVal newName As String(), ByVal newMetadatos As MetaDatosCAPRA)
+        ByVal newNumIntenisities As Integer, ByVal newNumScenarios As Integer, ByVal newNumMoments As Integer, ByVal newFrec As Double(), ByVal newName As String(), ByVal newMetadatos As MetadatosCAPRA.MetaDatosCAPRA)
 
         MetaDatos = newMetadatos.SuperClon
 
@@ -364,7 +364,7 @@ Faltan_Grids:
     ''' Same as OpenWrite but in Lineal mode. Every grid added must have Ny = 3.
     ''' </summary>
     Public Sub OpenWriteLineal(ByVal Archivo As String, ByVal newVariableType As WELTEZO.FileTypes.Enumeraciones.TipoVariable, ByVal newHazardtype As TipoAmenaza, ByVal newRandomType As WELTEZO.RandomFunctions.TipoDistribucion, _
-                               ByVal newNumIntenisities As Integer, ByVal newNumScenarios As Integer, ByVal newNumMoments As Integer, ByVal newFrec As Double(), ByVal newName As String(), ByVal newMetadatos As MetaDatosCAPRA)
+                               ByVal newNumIntenisities As Integer, ByVal newNumScenarios As Integer, ByVal newNumMoments As Integer, ByVal newFrec As Double(), ByVal newName As String(), ByVal newMetadatos As MetadatosCAPRA.MetaDatosCAPRA)
 
         MetaDatos = newMetadatos.SuperClon
         Dim i As Integer = 0
@@ -395,7 +395,7 @@ Faltan_Grids:
     ''' AddSismoPar.
     ''' </summary>
     Public Sub OpenWriteParametrico(ByVal Archivo As String, ByVal newVariableType As WELTEZO.FileTypes.Enumeraciones.TipoVariable, ByVal newHazardtype As TipoAmenaza, ByVal newRandomType As WELTEZO.RandomFunctions.TipoDistribucion, _
-                               ByVal newNumScenarios As Integer, ByVal newNumMoments As Integer, ByVal newFrec As Double(), ByVal newName As String(), ByVal AtMod As Attenuation.ModeloAtenuacion(), ByVal Periodos As Double(), ByVal newMetadatos As MetaDatosCAPRA)
+                               ByVal newNumScenarios As Integer, ByVal newNumMoments As Integer, ByVal newFrec As Double(), ByVal newName As String(), ByVal AtMod As Attenuation.ModeloAtenuacion(), ByVal Periodos As Double(), ByVal newMetadatos As MetadatosCAPRA.MetaDatosCAPRA)
 
         If newHazardtype <> TipoAmenaza.Sismo Then Throw New InvalidCastException("La amenaza paramétrica sólo se ha definido para sismo")
         MetaDatos = newMetadatos.SuperClon
@@ -758,7 +758,7 @@ Faltan_Grids:
 
         Dim va As WELTEZO.RandomFunctions.VariableAleatoria
 
-        Dim Ordenadas As Attenuation.Attenuation.Ordenadas = New Attenuation.Attenuation.Ordenadas
+        Dim Ordenadas As Crisis.Attenuation.Attenuation.Ordenadas = New Crisis.Attenuation.Attenuation.Ordenadas
         Dim Zmax As Double, Zmin As Double
         ' The range runs from a third of Zini up to three times Zfin. With Zini 0 it spans
         ' three decades: Zfin 2 gives 0.006 to 6. Zini 0.1 gives a low end of 0.0333.
@@ -773,7 +773,7 @@ Faltan_Grids:
         Ordenadas.Llena(Zmin, Zmax, 1.0, "Nothing")
         ' SetNA is called on the type, so the number of levels is shared by every Ordenadas,
         ' not just this one.
-        Attenuation.Attenuation.Ordenadas.SetNA(NumIntensityPoints)
+        Crisis.Attenuation.Attenuation.Ordenadas.SetNA(NumIntensityPoints)
         ' Scenario 1 supplies the header and the Sa and ln(Sa) rows for all scenarios, so
         ' every scenario must have the same columns.
         Me.ReadScenario(1)
@@ -846,7 +846,7 @@ Faltan_Grids:
 
         ' The temporary file stores each return period as the frequency of its scenario, with
         ' one intensity and one moment.
-        mf.OpenWriteLineal(ArchivoFinal, mvarVariableType, mvarHazardType, mvarRandomType, 1, NumPeriodos, 1, TempIML, TempScenName, New MetaDatosCAPRA)
+        mf.OpenWriteLineal(ArchivoFinal, mvarVariableType, mvarHazardType, mvarRandomType, 1, NumPeriodos, 1, TempIML, TempScenName, New MetadatosCAPRA.MetaDatosCAPRA)
         For i = 1 To NumPeriodos
             ' Cabe.Ny must be 3, or AddGRN rejects the grid.
             Dim auxm = New ModGRN(mvarVariableType, Cabe.Nx, Cabe.Ny, Cabe.Xlo, Cabe.Xhi, Cabe.Ylo, Cabe.Yhi, BLmin(i), BLmax(i))
@@ -904,7 +904,7 @@ Faltan_Grids:
 
         Dim va As WELTEZO.RandomFunctions.VariableAleatoria
 
-        Dim Ordenadas As Attenuation.Attenuation.Ordenadas = New Attenuation.Attenuation.Ordenadas
+        Dim Ordenadas As Crisis.Attenuation.Attenuation.Ordenadas = New Crisis.Attenuation.Attenuation.Ordenadas
         Dim NY As Integer
         ReDim V(ComputationGrid.Nlo, ComputationGrid.Nla, NumIntensityPoints)
         Array.Clear(V, 0, V.Length)
@@ -927,7 +927,7 @@ Faltan_Grids:
         End If
 
         Ordenadas.Llena(ZMIN, zmax, 1.0, "Nothing")
-        Attenuation.Attenuation.Ordenadas.SetNA(NumIntensityPoints)
+        Crisis.Attenuation.Attenuation.Ordenadas.SetNA(NumIntensityPoints)
 
 
         Dim Centro As New PointType
@@ -1189,7 +1189,7 @@ Faltan_Grids:
         Dim reader As IO.BinaryReader
         Dim NumModelos As Integer
         Dim i As Integer, w As Integer
-        Dim ordenada() As Attenuation.Attenuation.Ordenadas 'Aceleraciones espectrales que queremos a la salida del modelo
+        Dim ordenada() As Crisis.Attenuation.Attenuation.Ordenadas 'Aceleraciones espectrales que queremos a la salida del modelo
         Dim ModeloFicheroTXT As ArrayList
         Dim Nombre As String
 

@@ -110,6 +110,7 @@ Imports WELTEZO.SiteEffects
     ''' <returns></returns>
     ''' <remarks></remarks>
     ReadOnly Property Frequency(ByVal index As Integer) As Double
+    ReadOnly Property ScenarioName(ByVal index As Integer) As String
 
     ''' <summary>
     ''' Function used to extract the value of the intensity

@@ -51,6 +51,14 @@ End Property
 #End Region
 
 
+Public Sub New(ByVal zoom As BoundingBox, ByVal width As Integer, ByVal height As Integer, ByVal back As Color, ByVal font As Font)
+    PonEscalaLogica(zoom.Xmin, zoom.Xmax, zoom.Ymin, zoom.Ymax)
+    mvarEscPixels = New Rectangle(0, 0, width, height)
+    mvarBackColor = back
+    mvarFont = font
+    mvarBrush = New SolidBrush(Color.Black)
+End Sub
+
 #Region "PUBLIC Subs"
 Public Sub DibujaGRN(ByVal malla As ModGRN, ByVal colStruc As ColorStructure, Optional ByVal blending As Byte = 0)
     Dim p1 As New PointType

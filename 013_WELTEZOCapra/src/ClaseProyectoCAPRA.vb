@@ -738,8 +738,9 @@ Partial Public Class ClaseProyectoCapra
                 ' A hazard is added only if both its file and its vulnerability file are read.
                 ' Temporality line i - 1 of the zero-based list belongs to hazard i.
                 Dim Leyovul As Boolean = True
-                Dim Ame1 As IAME = AMEFactory.getAME(Ame(i))
-                If Not DirectCast(Ame1, IAMEParticular).OpenRead(Ame(i)) Then
+                Dim Ame1 As IAME = Nothing
+                Try : Ame1 = AMEFactory.getAME(Ame(i)) : Catch ex As InvalidCastException : End Try
+                If Ame1 Is Nothing OrElse Not DirectCast(Ame1, IAMEParticular).OpenRead(Ame(i)) Then
                     Leyovul = False
                     AddErrorUU("Error al abrir el archivo de amenaza " & Ame(i), Result)
                 End If
@@ -1524,7 +1525,7 @@ Partial Public Class ClaseProyectoCapra
                         ' frequency 0.01 becomes 5000 for SetEPEdificio and adds 5000 × 0.01 = 50
                         ' to the field. When all scenarios run, no scaling is applied and each
                         ' field accumulates the sum of prima times frequency.
-                        If lim1 = lim2 Then primaMultiple = primaMultiple * (1 / (Peligro(BaseIndex)).currentScenarioFrequency)
+                        If Escenario <> 0 Then primaMultiple = primaMultiple * (1 / (Peligro(BaseIndex)).currentScenarioFrequency)
                         Res1.SetEPEdificio(i, primaMultiple, 1.0, 1.0)
                         ' The field was zeroed in ComputeRisk and grows by one term per scenario
                         ' in this loop. The column after CampoPrimaFisica is taken as the relative
@@ -1613,7 +1614,7 @@ Partial Public Class ClaseProyectoCapra
 
         '------------------------------ Se lee el archivo de exposición y se determina si existe en la zona de estudio
 
-        PrintLine(IFileLog, "Inicio cálculo", TAB(50), Timer)
+        PrintLine(IFileLog, "Inicio cálculo", TAB(50), DateAndTime.Timer)
         For it = 1 To Me.NumArchivosExpo
             If ExpoActiva(it) Then
                 RaiseEvent Mensaje("Leyendo archivo de exposición")
@@ -1631,7 +1632,7 @@ Partial Public Class ClaseProyectoCapra
                 For i = 1 To ErroresAlCargarExpo.Count
                     Resultado.Add(ErroresAlCargarExpo(i - 1))
                 Next
-                PrintLine(IFileLog, "Cargo archivo Expo " & it, TAB(50), Timer)
+                PrintLine(IFileLog, "Cargo archivo Expo " & it, TAB(50), DateAndTime.Timer)
 
                 '------------------------- Se crea el archivo de resultados -------------------------------------------------------
                 mvarRiesgo = New Shape
@@ -1686,7 +1687,7 @@ Partial Public Class ClaseProyectoCapra
                 AddMapaRiesgo(mvarRiesgo.FileName)
                 mvarRiesgo.Close()
                 mvarExpo.Close()
-                PrintLine(IFileLog, "Escribo archivo de riesgo " & it, TAB(50), Timer)
+                PrintLine(IFileLog, "Escribo archivo de riesgo " & it, TAB(50), DateAndTime.Timer)
             End If
             RaiseEvent TerminoProcesarExposicion(it / NumArchivosExpo * 100)
 
@@ -1696,7 +1697,7 @@ Partial Public Class ClaseProyectoCapra
         WriteRiskMetadata()
 
         RaiseEvent Mensaje("Cálculo terminado")
-        PrintLine(IFileLog, "Cálculo terminado ", TAB(50), Timer)
+        PrintLine(IFileLog, "Cálculo terminado ", TAB(50), DateAndTime.Timer)
         Dim ISCIFILE(0) As Integer
         ISCIFILE(0) = IFileLog
         FileClose(ISCIFILE)
@@ -1746,12 +1747,12 @@ Partial Public Class ClaseProyectoCapra
             ' The PF_T and PH_T columns receive the accumulated losses, and their PRF_T and PRU_T
             ' neighbours receive the relative values.
             Resp = Me.EvaluaRiesgoTemporalidad(indexes, Escenario, SE, columnaFisica, columnaHumana)
-            PrintLine(IFileLog, "Evalúo temporalidad " & indexTemp, TAB(50), Timer)
+            PrintLine(IFileLog, "Evalúo temporalidad " & indexTemp, TAB(50), DateAndTime.Timer)
         Else
             ' With validation errors nothing is evaluated, and an empty result with zero scenarios
             ' is returned.
             errores.AddRange(errorValidaTemporalidad)
-            PrintLine(IFileLog, "Errores en la temporalidad " & indexTemp, TAB(50), Timer)
+            PrintLine(IFileLog, "Errores en la temporalidad " & indexTemp, TAB(50), DateAndTime.Timer)
         End If
         Return Resp
     End Function
@@ -1794,31 +1795,31 @@ Partial Public Class ClaseProyectoCapra
             Select Case tipo
                 Case TipoAmenaza.Sismo
                     Return "SISMO"
-                Case TipoAmenaza.Vientos
+                Case TipoAmenaza.Viento
                     Return "VIENTO"
                 Case TipoAmenaza.Deslizamiento
                     Return "DESLIZ"
-                Case TipoAmenaza.MareasTormentas
+                Case TipoAmenaza.MareaDeTormenta
                     Return "MAREA"
-                Case TipoAmenaza.LluviasNormales
+                Case TipoAmenaza.LluviaNoHuracanada
                     Return "LLUVIAN"
-                Case TipoAmenaza.LluviasHuracanadas
+                Case TipoAmenaza.LluviaHuracanada
                     Return "LLUVIAH"
-                Case TipoAmenaza.CenizaVolcanica
+                Case TipoAmenaza.VolcánCenizas
                     Return "VOLCANC"
                 Case TipoAmenaza.Tsunami
                     Return "TSUNAMI"
-                Case TipoAmenaza.DeslizamientoSostenido
+                Case TipoAmenaza.DeslizamientoSismo
                     Return "DESLIZS"
-                Case TipoAmenaza.DeslizamientoLargo
+                Case TipoAmenaza.DeslizamientoLluvia
                     Return "DESLIZL"
-                Case TipoAmenaza.Inundacion
+                Case TipoAmenaza.Inundación
                     Return "INUNDA"
-                Case TipoAmenaza.Socavacion
+                Case TipoAmenaza.Socavación
                     Return "SOCAVA"
-                Case TipoAmenaza.LahareVolcanico
+                Case TipoAmenaza.VolcánLava
                     Return "VOLCANL"
-                Case TipoAmenaza.FlujoPiroclastico
+                Case TipoAmenaza.VolcánFlujos
                     Return "VOLCANF"
                 Case TipoAmenaza.Otros
                     Return "OTROS"

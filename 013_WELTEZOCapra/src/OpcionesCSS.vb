@@ -36,6 +36,8 @@ Public Enum TipoMetodoVul
     Wind
     Deaths_EQ
     Deaths
+    Datos_empiricos
+    Interval
 End Enum
 
 

@@ -2,7 +2,7 @@ Imports WELTEZO.HazardGrid
 
 Public Class VulnerabilidadCapraRW
     Public [Abstract] As String = String.Empty
-    Public HazardType As WELTEZO.HazardGrid.TipoAmenaza = TipoAmenaza.Sin_Amenaza
+    Public HazardType As WELTEZO.HazardGrid.TipoAmenaza = TipoAmenaza.Vacia
     Public StructuralSystems As New List(Of StructuralItem)
 
     ''' <summary>

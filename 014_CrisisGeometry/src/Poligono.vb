@@ -122,8 +122,8 @@
         Dim oreja As Boolean = True
         For Each m As Integer In idx
           Dim p As PointType = mvarV(m)
-          If p Is a OrElse p Is b OrElse p Is c Then Continue For
-          If cr > 0 AndAlso sg * Triangulo.Lado(a, b, p) > 0 AndAlso sg * Triangulo.Lado(b, c, p) > 0 AndAlso sg * Triangulo.Lado(c, a, p) > 0 Then oreja = False : Exit For
+          If Igual(p, a) OrElse Igual(p, b) OrElse Igual(p, c) Then Continue For
+          If cr > 0 AndAlso sg * Triangulo.Lado(a, b, p) >= 0 AndAlso sg * Triangulo.Lado(b, c, p) >= 0 AndAlso sg * Triangulo.Lado(c, a, p) >= 0 Then oreja = False : Exit For
         Next
         If oreja Then
           nt += 1
@@ -144,6 +144,10 @@
     nt += 1
     res(nt) = Triangulo.LlenaConVertices(mvarV(idx(0)), mvarV(idx(1)), mvarV(idx(2)))
     Return res
+  End Function
+
+  Private Shared Function Igual(ByVal p As PointType, ByVal q As PointType) As Boolean
+    Return p.x = q.x AndAlso p.y = q.y
   End Function
 
   ''' <summary>Point in polygon, in plan (x, y), by ray crossing.</summary>
