@@ -194,8 +194,8 @@ Imports WELTEZO.Geometry.Grid.MallaGrid
             PrintLine(NBlwFile, DX)
             PrintLine(NBlwFile, Rot1)
             PrintLine(NBlwFile, Rot2)
-            ' This is written negated, matching the sign rule the header uses for YDIM.
-            PrintLine(NBlwFile, -DY)
+            ' Written as held, so Lee reads back the same sign.
+            PrintLine(NBlwFile, DY)
             PrintLine(NBlwFile, X0)
             PrintLine(NBlwFile, Y0)
 
@@ -521,7 +521,7 @@ Imports WELTEZO.Geometry.Grid.MallaGrid
         Select Case CabezaBIL.NBITS
             Case 8 : Valor = br.ReadByte
             Case 16 : Valor = br.ReadInt16
-            Case 32 : Valor = br.ReadSingle
+            Case 32 : Valor = br.ReadInt32
         End Select
         Return Valor
     End Function

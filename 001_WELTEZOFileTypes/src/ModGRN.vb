@@ -1003,7 +1003,7 @@ Public Class ModGRN
     Public Shared Function getID(version As VersionesGRNSoportadas) As Byte()
         Select Case version
             Case VersionesGRNSoportadas.Colombia
-                Return {68, 83, 82, 66}
+                Return {78, 67, 79, 76}
             Case VersionesGRNSoportadas.GRNByte
                 Return {1, 83, 66, 66}
             Case VersionesGRNSoportadas.GRNDouble
@@ -1021,7 +1021,7 @@ Public Class ModGRN
             Case VersionesGRNSoportadas.Surfer6Binario
                 Return {68, 83, 66, 66}
             Case VersionesGRNSoportadas.Surfer7Binario
-                Return {1, 83, 66, 66}
+                Return {68, 83, 82, 66}
             Case Else
                 Return {0, 0, 0, 0}
         End Select

@@ -86,7 +86,7 @@ Partial Public Class frmPrincipal
     ''' An array declared without bounds is Nothing until ReDim runs, so reading its Length or an
     ''' element before that throws.
     ''' </summary>
-    Dim PicExp() As PictureBox              'Guarda las imagenes de los botones
+    Dim PicExp(-1) As PictureBox            'Guarda las imagenes de los botones
     ''' <summary>
     ''' ArrUndos also starts as Nothing, and PosUndos starts at 0 while the array is still
     ''' unallocated. Any code that indexes with PosUndos must allow for both.
