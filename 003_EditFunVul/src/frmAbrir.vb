@@ -145,7 +145,7 @@ Public Class frmAbrir
                 'Lee el archivo seleccionado
                 Fun.Lee(opfdBuscar.FileName)
 
-                Principal.tsslMensaje.Text = My.Resources.MultIdioma.String102
+                Principal.tsslMensaje.Text = My.Resources.MultIdioma.String103
 
                 Vezes = 0
                 Principal.pbCubreProg.Visible = False
@@ -162,13 +162,18 @@ Public Class frmAbrir
 
                     If Not (IsNothing(Item)) Then
 
+                        'El nombre de la función es el nombre del archivo, no el de la función
+                        Dim ArchiveName As String = Path.GetFileNameWithoutExtension(Item.FileName)
+                        Dim Inicio As Integer = InStr(ArchiveName, "_") + 1
+                        Dim Fin As Integer = InStrRev(ArchiveName, "(")
+
                         'Busca si algún miembro de la lista actual posee la función de vulnerabilidad
                         'actual
                         For j = 0 To FunVuls.Length - 1
                             ' Leaving this loop without Exit For leaves j = FunVuls.Length, which
                             ' the test below reads as no local function with the same name.
                             If FunVuls(j).Origen = -1 Then
-                                If UCase(FunVuls(j).Funcion.FileName) = UCase(Item.FileName) Then Exit For
+                                If UCase(FunVuls(j).Funcion.FileName) = UCase(If(Fin > 0 And Inicio > 1, Mid(ArchiveName, Inicio, Fin - Inicio), ArchiveName)) Then Exit For
                             End If
                         Next
 
@@ -182,11 +187,6 @@ Public Class frmAbrir
 
                             'Graba los valores de la nueva función abierta
                             FunVuls(FunVuls.Length - 1).Funcion = Item
-
-                            'El nombre de la función es el nombre del archivo, no el de la función
-                            Dim ArchiveName As String = Path.GetFileNameWithoutExtension(Item.FileName)
-                            Dim Inicio As Integer = InStr(ArchiveName, "_") + 1
-                            Dim Fin As Integer = InStrRev(ArchiveName, "(")
 
                             If Fin > 0 And Inicio > 1 Then
                                 FunVuls(FunVuls.Length - 1).Funcion.FileName = Mid(ArchiveName, Inicio, Fin - Inicio)
@@ -332,13 +332,14 @@ Public Class frmAbrir
             cbTipoAmen.Items.Add(Item2)
         Next
 
-        ' Once a hazard type is fixed, the combo is locked to it and the search starts at once.
+        ' Once a hazard type is fixed, the combo is locked to it and, while the database search
+        ' is offered, the search starts at once.
         If TimoAmenaza >= 0 Then
             cbTipoAmen.SelectedIndex = TimoAmenaza
             cbTipoAmen.Enabled = False
 
             'Realiza la búsqueda
-            btBuscar_Click(Nothing, Nothing)
+            If lbBuscaRed.Enabled Then btBuscar_Click(Nothing, Nothing)
 
         Else
 
@@ -425,7 +426,7 @@ Public Class frmAbrir
             cbTipoAmen.Enabled = False
 
             'Realiza la búsqueda
-            btBuscar_Click(Nothing, Nothing)
+            If lbBuscaRed.Enabled Then btBuscar_Click(Nothing, Nothing)
 
         Else
 

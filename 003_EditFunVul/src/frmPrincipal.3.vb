@@ -373,8 +373,8 @@ Partial Public Class frmPrincipal
         Dim Pincel As Pen = New Pen(Brushes.Black, 1.0)
         Dim XPos As Single
         pgMetadatos.SelectedObject = Nothing
-        ' Index 1 of VistaPrevia is shown for rbVerFisica, index 0 otherwise.
-        If rbVerFisica.Checked Then Di = 1
+        ' Index 1 of VistaPrevia (the human curve) is shown for rbVerHumana, index 0 (physical) otherwise.
+        If rbVerHumana.Checked Then Di = 1
 
         If FunVuls.Length > 0 Then
             pbCurva.Visible = True

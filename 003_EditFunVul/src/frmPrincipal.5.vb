@@ -160,17 +160,17 @@ Partial Public Class frmPrincipal
         End If
 
         For I = 0 To TotParControl
-          If ArrConts(I).TextVal.Minimum <> TmpLim(I, 0) Then
-            ' A row whose upper limit is not above its lower limit falls back to a 0 to 100 range.
-            If I <= TmpLim.GetLength(0) And TmpLim(I, 1) > TmpLim(I, 0) Then
+          If I >= TmpLim.GetLength(0) OrElse ArrConts(I).TextVal.Minimum <> TmpLim(I, 0) Then
+            ' A row missing from the limits, or whose upper limit is not above its lower, gives 0 to 100.
+            If I < TmpLim.GetLength(0) AndAlso TmpLim(I, 1) > TmpLim(I, 0) Then
               ArrConts(I).TextVal.Minimum = TmpLim(I, 0)
             Else
               ArrConts(I).TextVal.Minimum = 0
             End If
             ArrConts(I).TextVal.Increment = (ArrConts(I).TextVal.Maximum - ArrConts(I).TextVal.Minimum) / 100
           End If
-          If ArrConts(I).TextVal.Maximum <> TmpLim(I, 1) Then
-            If I <= TmpLim.GetLength(0) And TmpLim(I, 1) > TmpLim(I, 0) Then
+          If I >= TmpLim.GetLength(0) OrElse ArrConts(I).TextVal.Maximum <> TmpLim(I, 1) Then
+            If I < TmpLim.GetLength(0) AndAlso TmpLim(I, 1) > TmpLim(I, 0) Then
               ArrConts(I).TextVal.Maximum = TmpLim(I, 1)
             Else
               ArrConts(I).TextVal.Maximum = 100

@@ -34,7 +34,7 @@ Partial Public Class frmPrincipal
         If PosUndos < 0 Or ArrUndos.Length < 0 Then
             zgcGrafica.Visible = False
             pnFondoGraf.Visible = Not zgcGrafica.Visible
-            Exit Sub
+            Me.Cursor = Cursors.Default : Exit Sub
         End If
         ' Raising this flag makes CambioPARAMETROS ignore the change events fired while the
         ' controls are filled from the undo state, so loading a state does not enable the apply
@@ -219,10 +219,10 @@ Partial Public Class frmPrincipal
         NomGru(1) = My.Resources.MultIdioma.String61
 
         For Cont = 0 To 1
-            ' An interval curve is resampled at each intensity of the base curve through
-            ' ReajustaCurva. When Cont equals CurCH, the base curve is resampled onto its own
+            ' An interval or manual-points curve is resampled at each intensity of the base curve
+            ' through ReajustaCurva. When Cont equals CurCH, the base curve is resampled onto its own
             ' grid.
-            If ParmsMET(Cont).Method = TipoMetodoVul.Interval Then
+            If ParmsMET(Cont).Method = TipoMetodoVul.Interval Or ParmsMET(Cont).Method = TipoMetodoVul.By_points Then
                 ReDim FI.PuntInt(CInt(nudPuntosCal.Value))
                 ReDim FI.PuntMDR(CInt(nudPuntosCal.Value))
                 ReDim FI.PuntSTD(CInt(nudPuntosCal.Value))
@@ -266,8 +266,9 @@ Partial Public Class frmPrincipal
     End Function
 
     Private Sub dgvPuntosMan_CellClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvPuntosMan.CellClick
-        ' Column index -1 is the row header. Clicking it selects that row for point editing.
-        If (e.ColumnIndex = -1 And e.RowIndex >= 0) Then
+        ' Column index -1 is the row header and 0 the read-only ID beside it (Mono raises no CellClick
+        ' for the header). Clicking either selects that row for point editing.
+        If (e.ColumnIndex <= 0 And e.RowIndex >= 0) Then
             btPunEditMDR.Enabled = True
             btPunEditSTD.Enabled = btPunEditMDR.Enabled
             FilaSEL = e.RowIndex

@@ -721,7 +721,7 @@ GoManual:               For i = 0 To TmpPg.Parameters.Count - 1
               VulnerabilityItem2Undo.Humana.ParmCalVal(FunVul.MetaData.HumanParameters.Parameters.Count - 1)
         For i = 0 To FunVul.MetaData.HumanParameters.Parameters.Count - 1
             VulnerabilityItem2Undo.Humana.ParmCalNom(0, i) = FunVul.MetaData.HumanParameters.Parameters(i).Name
-            VulnerabilityItem2Undo.Humana.ParmCalNom(1, i) = FunVul.MetaData.HumanParameters.Parameters(i).ParameterName
+            VulnerabilityItem2Undo.Humana.ParmCalNom(1, i) = FunVul.MetaData.HumanParameters.Parameters(i).Description
             VulnerabilityItem2Undo.Humana.ParmCalVal(i) = FunVul.MetaData.HumanParameters.Parameters(i).Value
         Next
 

@@ -127,7 +127,7 @@ Partial Public Class frmPrincipal
         For i = 0 To dgvPuntosMan.RowCount - 1
             ' Only the first intensity mismatch asks for confirmation; after that the remaining
             ' rows are not checked.
-            If CSng(dgvPuntosMan.Rows(i).Cells(1).Value) <> buf(0, i) Then
+            If CSng(dgvPuntosMan.Rows(i).Cells(1).Value) <> CSng(buf(0, i)) Then
                 i = MsgBox(FormatStr(My.Resources.MultIdioma.String82, 50), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, Text)
                 If i <> vbYes Then Exit Sub
                 Exit For

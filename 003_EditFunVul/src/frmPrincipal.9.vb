@@ -260,7 +260,7 @@ Partial Public Class frmPrincipal
         ' 6 entries, entries 5 and 6 go and the new step lands at index 4.
         ReDim Preserve ArrUndos(PosUndos + 1)
         PosUndos = PosUndos + 1
-        ArrUndos(PosUndos) = VulnerabilityItem2Undo(NewVul, ArrUndos(PosUndos).ConError, "")
+        ArrUndos(PosUndos) = VulnerabilityItem2Undo(NewVul, ArrUndos(PosUndos - 1).ConError, "")
 
         DibujarFuncion()
         VerfEstado()

@@ -401,7 +401,7 @@ Module modPrinc
     End Function
 
     Public Function NombreFILE(ByVal Archivo As String) As String
-        Dim Pos As Integer = InStrRev(Archivo, "\")
+        Dim Pos As Integer = Math.Max(InStrRev(Archivo, "\"), InStrRev(Archivo, "/"))
         Dim Res As String
         If Pos > 0 Then
             Res = Mid(Archivo, Pos + 1)
@@ -412,10 +412,10 @@ Module modPrinc
     End Function
 
     ''' <summary>
-    ''' Without a backslash the whole input is returned, not an empty string.
+    ''' Without a backslash or slash the whole input is returned, not an empty string.
     ''' </summary>
     Public Function NombreDIR(ByVal Archivo As String) As String
-        Dim Pos As Integer = InStrRev(Archivo, "\")
+        Dim Pos As Integer = Math.Max(InStrRev(Archivo, "\"), InStrRev(Archivo, "/"))
         Dim Res As String
         If Pos > 0 Then
             Res = Mid(Archivo, 1, Pos - 1)
