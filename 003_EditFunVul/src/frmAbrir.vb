@@ -332,14 +332,11 @@ Public Class frmAbrir
             cbTipoAmen.Items.Add(Item2)
         Next
 
-        ' Once a hazard type is fixed, the combo is locked to it and, while the database search
-        ' is offered, the search starts at once.
+        ' Once a hazard type is fixed, the combo is locked to it. The search, while the database
+        ' search is offered, is started by VisibleChanged, which follows Load on the first show.
         If TimoAmenaza >= 0 Then
             cbTipoAmen.SelectedIndex = TimoAmenaza
             cbTipoAmen.Enabled = False
-
-            'Realiza la búsqueda
-            If lbBuscaRed.Enabled Then btBuscar_Click(Nothing, Nothing)
 
         Else
 
@@ -453,7 +450,7 @@ Public Class frmAbrir
 
         End If
 
-        If btBuscar.Text = My.Resources.MultIdioma.String107 Then
+        If btBuscar.Text <> My.Resources.MultIdioma.String108 Then
             lbDispon.Items.Clear()
 
             btBuscar.Text = My.Resources.MultIdioma.String108
