@@ -29,4 +29,15 @@ Public Class FuncionDeVulnerabilidad
         Array.Copy(std, s, n + 1)
         Intensity = i : Me.MDR = m : StdDev = s
     End Sub
+
+    ' Linear in the table, constant beyond its ends.
+    Public Shared Function Interpola(x() As Double, y() As Double, v As Double) As Double
+        Dim n As Integer = UBound(x)
+        If v <= x(0) Then Return y(0)
+        If v >= x(n) Then Return y(n)
+        Dim j As Integer = 1
+        While x(j) < v : j += 1 : End While
+        If x(j) = x(j - 1) Then Return y(j)
+        Return y(j - 1) + (y(j) - y(j - 1)) * (v - x(j - 1)) / (x(j) - x(j - 1))
+    End Function
 End Class

@@ -109,8 +109,8 @@ Public Class CalcVul
         For i As Integer = 0 To NoPoints
             x(i) = i * DeltaInt
             If defs.Length = 0 Then
-                m(i) = Math.Min(1, Math.Max(0, Interpola(fv.Intensity, fv.MDR, x(i))))
-                s(i) = Math.Max(0, Interpola(fv.Intensity, fv.StdDev, x(i)))
+                m(i) = Math.Min(1, Math.Max(0, FuncionDeVulnerabilidad.Interpola(fv.Intensity, fv.MDR, x(i))))
+                s(i) = Math.Max(0, FuncionDeVulnerabilidad.Interpola(fv.Intensity, fv.StdDev, x(i)))
             Else
                 m(i) = Math.Min(1, Math.Max(0, Formula(pg.Method, v, x(i))))
                 s(i) = Math.Sqrt(v(defs.Length - 1) * m(i) * (1 - m(i)))
@@ -175,17 +175,6 @@ Public Class CalcVul
                 ' Interval: damage threshold uniform between Imin and Imax, (I - Imin) / (Imax - Imin).
                 Return (x - v(0)) / (v(1) - v(0))
         End Select
-    End Function
-
-    ' Linear in the table, constant beyond its ends.
-    Private Shared Function Interpola(x() As Double, y() As Double, t As Double) As Double
-        Dim n As Integer = UBound(x)
-        If t <= x(0) Then Return y(0)
-        If t >= x(n) Then Return y(n)
-        Dim j As Integer = 1
-        While x(j) < t : j += 1 : End While
-        If x(j) = x(j - 1) Then Return y(j)
-        Return y(j - 1) + (y(j) - y(j - 1)) * (t - x(j - 1)) / (x(j) - x(j - 1))
     End Function
 
     ''' <summary>Relabels the intensity type; False when the item already holds another type, as no conversion between types is defined.</summary>
@@ -287,37 +276,45 @@ Public Class CalcVul
         Return New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & My.Settings.AccessFile)
     End Function
 
-    ' Runs sql with the values bound in order to its "?" placeholders.
+    ' Runs sql on cn, opening it if needed, with the values bound in order to its "?" placeholders.
     Private Shared Function Consulta(cn As DbConnection, sql As String, ParamArray valores() As Object) As DataTable
-        Using cn
-            cn.Open()
-            Using cmd As DbCommand = cn.CreateCommand()
-                cmd.CommandText = sql
-                For Each v As Object In valores
-                    Dim p As DbParameter = cmd.CreateParameter()
-                    p.Value = v
-                    cmd.Parameters.Add(p)
-                Next
-                Dim t As New DataTable
-                Using r As DbDataReader = cmd.ExecuteReader()
-                    t.Load(r)
-                End Using
-                Return t
+        If cn.State <> ConnectionState.Open Then cn.Open()
+        Using cmd As DbCommand = cn.CreateCommand()
+            cmd.CommandText = sql
+            For Each v As Object In valores
+                Dim p As DbParameter = cmd.CreateParameter()
+                p.Value = v
+                cmd.Parameters.Add(p)
+            Next
+            Dim t As New DataTable
+            Using r As DbDataReader = cmd.ExecuteReader()
+                t.Load(r)
             End Using
+            Return t
         End Using
     End Function
 
     Public Shared Function Read_from_MySqlDB(sql As String, user As String, pass As String) As DataTable
-        Return Consulta(ConexionMySql(user, pass), sql)
+        Using cn As DbConnection = ConexionMySql(user, pass)
+            Return Consulta(cn, sql)
+        End Using
     End Function
 
     Public Shared Function Read_from_AccessDB(sql As String) As DataTable
-        Return Consulta(ConexionAccess(), sql)
+        Using cn As DbConnection = ConexionAccess()
+            Return Consulta(cn, sql)
+        End Using
     End Function
 
     ''' <summary>Rebuilds function id from FUNCTIONS, FUNCTION_POINTS and FUNCTION_PARAMETERS (CAPRAVul.sql); Nothing when there is no such row.</summary>
     Public Shared Function ReadFromDatabase(id As Integer, useMySql As Boolean) As VulnerabilityItem
-        Dim lee As Func(Of String, DataTable) = Function(sql) Consulta(If(useMySql, ConexionMySql(DB_User, DB_Pass), ConexionAccess()), sql, id)
+        Using cn As DbConnection = If(useMySql, ConexionMySql(DB_User, DB_Pass), ConexionAccess())
+            Return LeeFuncion(cn, id)
+        End Using
+    End Function
+
+    Private Shared Function LeeFuncion(cn As DbConnection, id As Integer) As VulnerabilityItem
+        Dim lee As Func(Of String, DataTable) = Function(sql) Consulta(cn, sql, id)
         Dim f As DataTable = lee("SELECT * FROM FUNCTIONS WHERE ID_fvu = ?")
         If f.Rows.Count = 0 Then Return Nothing
         Dim r As DataRow = f.Rows(0)

@@ -124,7 +124,7 @@ Public Class CalcVulTests
         Assert.Contains("Description" & vbTab & "w1", lineas)
     End Sub
 
-    Private Shared Sub Ejecuta(sql As String)
+    Friend Shared Sub Ejecuta(sql As String)
         Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=capravul;User ID=" & Usuario & ";Password=" & Clave)
             cn.Open()
             Using cmd As New MySqlCommand(sql, cn)

@@ -2,7 +2,6 @@ Imports System.Diagnostics
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports EditFunVul
-Imports MySqlConnector
 
 ' The login, the database search and open, and the help, tutor and online-explorer calls of the running program.
 <Collection("Programa")>
@@ -10,18 +9,9 @@ Public Class ConexionTests
     Private Const Usuario As String = "capravul", Clave As String = "capravul"
     Private Const Amenaza As Integer = 3
 
-    Private Shared Sub Ejecuta(sql As String)
-        Using cn As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=capravul;User ID=" & Usuario & ";Password=" & Clave)
-            cn.Open()
-            Using cmd As New MySqlCommand(sql, cn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
-    End Sub
-
     ' Rows 1 (read by the login's connection test) and 9101, both of hazard 3, with their points and parameters.
     Friend Shared Sub Filas()
-        Ejecuta("DELETE FROM FUNCTIONS WHERE ID_fvu IN (1, 9101) OR ID_Ame = 3; DELETE FROM FUNCTION_POINTS WHERE ID_fvu IN (1, 9101); DELETE FROM FUNCTION_PARAMETERS WHERE ID_fvu IN (1, 9101);" &
+        CalcVulTests.Ejecuta("DELETE FROM FUNCTIONS WHERE ID_fvu IN (1, 9101) OR ID_Ame = 3; DELETE FROM FUNCTION_POINTS WHERE ID_fvu IN (1, 9101); DELETE FROM FUNCTION_PARAMETERS WHERE ID_fvu IN (1, 9101);" &
                 "INSERT INTO FUNCTIONS VALUES (1, 3, 'Tapia', 6, 0, 'D_Tapia(m).fvu', 1, 1, 1, 'ana', NULL), (9101, 3, 'Bahareque', 6, 0, 'D_Bahareque(m).fvu', 1, 1, 1, 'ana', NULL);" &
                 "INSERT INTO FUNCTION_POINTS VALUES (1, 'F', 0, 0, 0, 0), (1, 'F', 1, 1, 0.5, 0.1), (9101, 'F', 0, 0, 0, 0), (9101, 'F', 1, 2, 0.8, 0.1), (9101, 'H', 0, 0, 0, 0), (9101, 'H', 1, 2, 0.01, 0);" &
                 "INSERT INTO FUNCTION_PARAMETERS VALUES (9101, 'F', 0, 'Iy', 0.1, 'Yield intensity');")
