@@ -372,6 +372,25 @@ Partial Public Class frmPrincipal
     End If
 
     If PunDow Then
+      If e.Button = Windows.Forms.MouseButtons.Left Then
+        ' The axes take the dragged rectangle (Zoom) or shift by the drag (Mover).
+        Dim X1, Y1, X2, Y2 As Double
+        zgcGrafica.GraphPane.ReverseTransform(LastPunto2, X1, Y1)
+        zgcGrafica.GraphPane.ReverseTransform(LastPunto, X2, Y2)
+        With zgcGrafica.GraphPane
+          If tsmiZoomWin.Checked Then
+            If X1 <> X2 And Y1 <> Y2 Then
+              .XAxis.Scale.Min = Math.Min(X1, X2) : .XAxis.Scale.Max = Math.Max(X1, X2)
+              .YAxis.Scale.Min = Math.Min(Y1, Y2) : .YAxis.Scale.Max = Math.Max(Y1, Y2)
+            End If
+          Else
+            .XAxis.Scale.Min -= X2 - X1 : .XAxis.Scale.Max -= X2 - X1
+            .YAxis.Scale.Min -= Y2 - Y1 : .YAxis.Scale.Max -= Y2 - Y1
+          End If
+        End With
+        zgcGrafica.AxisChange()
+        zgcGrafica.Invalidate()
+      End If
       pnFondoGraf.Visible = False
       pnFondoGraf.Image = Nothing
       pnFondoGraf.SendToBack()

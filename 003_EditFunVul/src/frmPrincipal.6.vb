@@ -219,10 +219,10 @@ Partial Public Class frmPrincipal
         NomGru(1) = My.Resources.MultIdioma.String61
 
         For Cont = 0 To 1
-            ' An interval or manual-points curve is resampled at each intensity of the base curve
+            ' An interval, manual-points or empirical curve is resampled at each intensity of the base curve
             ' through ReajustaCurva. When Cont equals CurCH, the base curve is resampled onto its own
             ' grid.
-            If ParmsMET(Cont).Method = TipoMetodoVul.Interval Or ParmsMET(Cont).Method = TipoMetodoVul.By_points Then
+            If ParmsMET(Cont).Method = TipoMetodoVul.Interval Or ParmsMET(Cont).Method = TipoMetodoVul.By_points Or ParmsMET(Cont).Method = TipoMetodoVul.Datos_empiricos Then
                 ReDim FI.PuntInt(CInt(nudPuntosCal.Value))
                 ReDim FI.PuntMDR(CInt(nudPuntosCal.Value))
                 ReDim FI.PuntSTD(CInt(nudPuntosCal.Value))

@@ -304,7 +304,7 @@ Partial Public Class frmPrincipal
                 Else
 
                     'Se llena la curva con la función original
-                    FV.Llena(CInt(nudPuntosCal.Value), ptmpINT, ptmpINT, ptmpINT)
+                    If cbTipoCalc.SelectedIndex <> WELTEZO.Capra.TipoMetodoVul.Datos_empiricos Then FV.Llena(CInt(nudPuntosCal.Value), ptmpINT, ptmpINT, ptmpINT)
 
                     'Se genera el nuevo método
                     TmpPg = Change_method(cbTipoCalc.SelectedIndex)

@@ -35,3 +35,11 @@ CREATE TABLE IF NOT EXISTS FUNCTION_PARAMETERS (
   Description VARCHAR(255) NOT NULL DEFAULT '',
   PRIMARY KEY (ID_fvu, Curve, Num)
 );
+
+-- Function 1, which the program's login reads to test the connection: an earthquake curve of method
+-- Vulnerability_1 (Gamma0 400 Gal, Rho 2, Var_factor 0.2) on PGA in Gal. IGNORE keeps a second load harmless.
+INSERT IGNORE INTO FUNCTIONS VALUES (1, 1, 'Example', 4, 0, 'S_Example(Gal).fvu', 1, 2, 1, '', NULL);
+INSERT IGNORE INTO FUNCTION_POINTS VALUES (1, 'F', 0, 0, 0, 0), (1, 'F', 1, 200, 0.1591, 0.1636), (1, 'F', 2, 400, 0.5, 0.2236),
+  (1, 'F', 3, 600, 0.7898, 0.1822), (1, 'F', 4, 800, 0.9375, 0.1083), (1, 'F', 5, 1000, 0.9869, 0.0509);
+INSERT IGNORE INTO FUNCTION_PARAMETERS VALUES (1, 'F', 0, 'Gamma0', 400, 'Intensity of 50 % damage'), (1, 'F', 1, 'Rho', 2, 'Shape exponent'),
+  (1, 'F', 2, 'Var_factor', 0.2, 'Variance factor k: StdDev = Sqrt(k MDR (1 - MDR))');

@@ -273,6 +273,7 @@ Public Class CalcVul
     End Function
 
     Private Shared Function ConexionAccess() As DbConnection
+        If Not System.IO.File.Exists(My.Settings.AccessFile) Then Throw New System.IO.FileNotFoundException("No such Access file: " & My.Settings.AccessFile, My.Settings.AccessFile)
         Return New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & My.Settings.AccessFile)
     End Function
 

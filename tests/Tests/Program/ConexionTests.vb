@@ -146,6 +146,38 @@ Public Class ConexionTests
         Assert.Equal(2, Lista.Count)
     End Sub
 
+    <Fact>
+    Public Sub Logged_Out_Search_Without_The_Access_File_Shows_Its_Message_And_The_Program_Stays_Up()
+        Dim Restaura = BibliotecaVacia()
+        Dim P = Programa.Principal
+        Dim Carga = GetType(frmPrincipal).GetField("SisLOAD", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Try
+            ' As at the start: the designer's toggle checked, nobody logged in.
+            Programa.Ui(Sub()
+                            Carga.SetValue(P, False) : P.cbUserID.Checked = True : Carga.SetValue(P, True)
+                        End Sub)
+            Assert.Empty(AbrirDelServidor(Function(l) True))
+            Assert.Equal(EditFunVul.My.Resources.MultIdioma.String111, Programa.Ui(Function() Programa.Ventana(Of frmAbrir)().lbMensaje.Text))
+            GC.Collect() : GC.WaitForPendingFinalizers()
+            Assert.True(Programa.Ui(Function() P.Visible))
+        Finally
+            Restaura()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Login_Works_On_A_Database_Loaded_From_The_Schema_File()
+        CalcVulTests.Ejecuta("DELETE FROM FUNCTIONS WHERE ID_fvu = 1; DELETE FROM FUNCTION_POINTS WHERE ID_fvu = 1; DELETE FROM FUNCTION_PARAMETERS WHERE ID_fvu = 1;" &
+                             File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CAPRAVul.sql")))
+        Dim Restaura = BibliotecaVacia()
+        Try
+            Entrar(Usuario, Clave)
+            Assert.True(Programa.Ui(Function() Programa.Principal.cbUserID.Checked And modPrinc.TipoConex))
+        Finally
+            Restaura()
+        End Try
+    End Sub
+
     ' Mono hands a help file to the viewer named in MONO_HELP_VIEWER; a script standing in for it records what it gets.
     Private Shared Function ConVisor(Accion As Action) As String
         Dim Dir = Path.Combine(Path.GetTempPath(), "conexion_" & Guid.NewGuid().ToString("N"))

@@ -430,6 +430,60 @@ Public Class EdicionTests
     End Sub
 
     <Fact>
+    Public Sub Every_Fragility_Parameter_Can_Be_Scrolled_To()
+        Editar(Funcion("Fragil", TipoMetodoVul.Fragility))
+        Programa.Ui(Sub()
+                        P.pnConModi.ScrollControlIntoView(Caja(5))
+                        Assert.InRange(Caja(5).Bottom, 0, P.pnConModi.ClientSize.Height)
+                        P.pnConModi.AutoScrollPosition = New Drawing.Point(0, 0)
+                    End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Datos_Empiricos_Keeps_The_Curve_And_Leaving_It_Logged_Out_Takes_The_Boxes()
+        Editar(Funcion("Empirica2"))
+        Dim Antes = Curva("MDR")
+        Programa.Ui(Sub()
+                        P.cbTipoCalc.SelectedIndex = TipoMetodoVul.Datos_empiricos
+                        Programa.Clic(P.btAplicarFun)
+                    End Sub)
+        Iguales(Antes, Curva("MDR"))
+        Programa.Ui(Sub()
+                        P.cbTipoCalc.SelectedIndex = TipoMetodoVul.Vulnerability_1
+                        Programa.Clic(P.btAplicarFun)
+                    End Sub)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        Iguales(MDRSegunCajas(), Curva("MDR"))
+    End Sub
+
+    <Fact>
+    Public Sub Zoom_And_Move_Take_The_Drag_And_Redraw_Shows_The_Whole_Curve()
+        Editar(Funcion("Zoom"))
+        Dim Escala = Function() Programa.Ui(Function() {P.zgcGrafica.GraphPane.XAxis.Scale.Min, P.zgcGrafica.GraphPane.XAxis.Scale.Max, P.zgcGrafica.GraphPane.YAxis.Scale.Min, P.zgcGrafica.GraphPane.YAxis.Scale.Max})
+        Dim Todo = Escala()
+        Dim Arrastra = Sub(Menu As ToolStripMenuItem, X1 As Single, Y1 As Single, X2 As Single, Y2 As Single)
+                           Programa.Ui(Sub()
+                                           If Not Menu.Checked Then Menu.PerformClick()
+                                           Dim R = P.zgcGrafica.GraphPane.Chart.Rect
+                                           Evento(P.zgcGrafica, "OnMouseDown", Raton(MouseButtons.Left, CInt(R.Left + X1 * R.Width), CInt(R.Top + Y1 * R.Height)))
+                                           Evento(P.zgcGrafica, "OnMouseUp", Raton(MouseButtons.Left, CInt(R.Left + X2 * R.Width), CInt(R.Top + Y2 * R.Height)))
+                                       End Sub)
+                       End Sub
+        Arrastra(P.tsmiZoomWin, 0.25, 0.25, 0.75, 0.75)
+        Dim Zoom = Escala()
+        Assert.Equal(Todo(0) + (Todo(1) - Todo(0)) / 4, Zoom(0), (Todo(1) - Todo(0)) / 100)
+        Assert.Equal(Todo(0) + (Todo(1) - Todo(0)) * 3 / 4, Zoom(1), (Todo(1) - Todo(0)) / 100)
+        Assert.Equal(Todo(2) + (Todo(3) - Todo(2)) / 4, Zoom(2), (Todo(3) - Todo(2)) / 100)
+        Arrastra(P.tsmiMovWin, 0.5, 0.5, 0.25, 0.5)
+        Assert.Equal(Zoom(0) + (Zoom(1) - Zoom(0)) / 4, Escala()(0), (Zoom(1) - Zoom(0)) / 100)
+        Programa.Ui(Sub()
+                        P.tsmiMovWin.PerformClick()
+                        P.tsmiRedibujar.PerformClick()
+                    End Sub)
+        Assert.Equal(Todo, Escala())
+    End Sub
+
+    <Fact>
     Public Sub A_Stored_Parameter_Without_Limits_Gets_A_0_To_100_Box()
         Dim F = Funcion("Empirica", TipoMetodoVul.Datos_empiricos)
         F.MetaData.PhysicalParameters.Parameters.Add(New Parameter("Muestras", 12, "Number of samples"))
