@@ -1252,13 +1252,17 @@ Public Class ModGRN
     End Function
 
     Private Overloads Sub readColASCIIFile(fs As FileStream)
+        Dim posicionDelHeader = fs.Position
         mvarHeader = GridHeader.Read(fs)
         ' A type set before reading, for example by the constructor, is kept. Otherwise values
         ' are held as Single.
         If mvarTipo = TipoVariable.TipoVacio Then mvarTipo = TipoVariable.TipoSingle
         'Prepare the array to receive the variable
         ResizeGrid()
+        ' As in readGRNASCIIFile, this reader starts again at the header and steps over its six lines.
+        fs.Position = posicionDelHeader
         Dim reader As New StreamReader(fs)
+        For k As Integer = 1 To 6 : reader.ReadLine() : Next
         Dim icurrent As Integer = 0
         Dim line As String
         Dim parts() As String

@@ -185,7 +185,8 @@ Imports Crisis.Geometry
   ''' <summary>
   ''' Tiles are numbered row by row from the lower-left corner, with the general header's Nx and Ny
   ''' as tile counts per axis. Example: Xlo=0, Xhi=1000, Nx=4 gives tiles 250 wide; x=600 gives
-  ''' column 3, and in row 2 the tile number is (2-1)*4+3 = 7. The result is not range-checked;
+  ''' column 3, and in row 2 the tile number is (2-1)*4+3 = 7. A site on the right or upper edge
+  ''' (x = Xhi or y = Yhi) falls in the last column or row. The result is not range-checked;
   ''' callers must test it.
   ''' </summary>
   Public Function SacaNumeroDeMalla(ByVal Sitio As PointType) As Integer
@@ -198,6 +199,8 @@ Imports Crisis.Geometry
     Dim xPos As Integer = CInt(Int((Sitio.x - mvarCabeza.Xlo) / modx + 1))
     ' 2. Saca cuadrícula de topografía donde cae el cálculo en y eje en el que cayó el cálculo
     Dim yPos As Integer = CInt(Int((Sitio.y - mvarCabeza.Ylo) / mody + 1))
+    If Sitio.x = mvarCabeza.Xhi Then xPos = mvarCabeza.Nx
+    If Sitio.y = mvarCabeza.Yhi Then yPos = mvarCabeza.Ny
     ' 3. Se calcula a qué malla corresponde esta cuadrícula
     Return (yPos - 1) * mvarCabeza.Nx + xPos
   End Function

@@ -120,8 +120,9 @@ Public Class xmlRW
             ElseIf reader.NodeType = XmlNodeType.Whitespace And reading = True Then
                 ''es otra rama, creamos el dato y la agregamos al mapa
                 Dim nuevo As New dato
-                ' An empty element such as <a/> becomes an entry with no children and no value.
+                ' An empty element such as <a/> becomes an entry with no children and value "".
                 nuevo.hasChilds = IIf(isEmpty, False, True)
+                nuevo.valor = ""
                 nuevo.key = chDesc
                 nuevo.parent = parent
 

@@ -816,7 +816,7 @@ Public Function GrafGral(ByRef GHor As GraficaWELTEZO, ByRef GVer As GraficaWELT
     Next i
     For i = 1 To N
         If BanLogY Then
-            YiG(i) = CType(Math.Log10(Y(i)), Single)
+            If Y(i) > 0 Then YiG(i) = CType(Math.Log10(Y(i)), Single) Else YiG(i) = YgMin
         Else
             YiG(i) = Y(i)
         End If

@@ -123,10 +123,10 @@ Public Module Text
         Dim Lon As Int32
 
         Lon = Len(A)
-        ' Scanning from the end makes the last backslash win; a name without one is returned
-        ' unchanged.
+        ' Scanning from the end makes the last backslash or slash win; a name without one is
+        ' returned unchanged.
         For I = Lon To 1 Step -1
-            If Mid(A, I, 1) = "\" Then
+            If Mid(A, I, 1) = "\" Or Mid(A, I, 1) = "/" Then
                 Return Mid(A, I + 1, Lon - I)
             End If
         Next I

@@ -86,7 +86,7 @@ Imports System.Windows.Forms
             If P Is Nothing Then
                 EscPixels = Rectangle.FromLTRB(0, 0, Width, Height)
                 BackColor = Color.Wheat
-                Font = New Font(Font.SystemFontName, 8, FontStyle.Regular)
+                Font = New Font(SystemFonts.DefaultFont.Name, 8, FontStyle.Regular)
                 BM = New Bitmap(Width, Height)
             Else
                 EscPixels = Rectangle.FromLTRB(0, 0, P.Width, P.Height)
@@ -96,6 +96,7 @@ Imports System.Windows.Forms
             End If
             Gr = Graphics.FromImage(BM)
             Gr.Clear(BackColor)
+            If P Is Nothing Then Exit Sub
             Gra = P.CreateGraphics
             Gra.DrawImage(BM, 0, 0)
             Gra.Dispose()

@@ -34,4 +34,9 @@ Public Class GeneralFunctionsTests
         Assert.Equal("fin", Valores(4))
         Assert.Equal(0, Text.Descifra("   ", Valores))
     End Sub
+
+    <Fact>
+    Public Sub QuitaPath_Takes_Name_After_Last_Slash()
+        Assert.Equal("Atenuacion.atn", Text.QuitaPath("/tmp/modelos/Atenuacion.atn"))
+    End Sub
 End Class

@@ -20,4 +20,13 @@ Public Class GraphTests
         Assert.Equal(Color.White.ToArgb(), antes.ToArgb())
         Assert.True(cambiados > 50)
     End Sub
+
+    <Fact>
+    Public Sub ScaleMOS_Without_PictureBox_Draws_On_Own_Bitmap()
+        Dim G As New Graficas.GRAPH_MOS()
+        G.ScaleMOS(Nothing, 0, 0, 10, 10, 60, 40)
+        G.PolyLineaMOS(Nothing, New Double() {0, 0, 10}, New Double() {0, 0, 10}, 2, Color.Red, 3)
+        Assert.Equal({60, 40}, {G.BM.Width, G.BM.Height})
+        Assert.Equal(Color.Red.ToArgb(), G.BM.GetPixel(30, 20).ToArgb())
+    End Sub
 End Class

@@ -27,4 +27,18 @@ Public Class HerramientasTests
         Assert.Equal("El archivo no existe", leido.readXML(archivo & ".no"))
         File.Delete(archivo)
     End Sub
+
+    <Fact>
+    Public Sub XmlRW_Reads_And_Writes_Empty_Value()
+        Dim archivo = Path.Combine(Path.GetTempPath(), "xmlrw_" & Guid.NewGuid().ToString("N") & ".xml")
+        Dim xml As New xmlRW()
+        xml.addKE("Vacio", "", xml.addKE("Config", "", 0, True))
+        xml.writeXML(archivo)
+        Dim leido As New xmlRW()
+        leido.readXML(archivo)
+        Assert.Equal("", leido.getValue("Vacio"))
+        leido.writeXML(archivo)
+        Assert.Contains("<Vacio />", File.ReadAllText(archivo))
+        File.Delete(archivo)
+    End Sub
 End Class

@@ -62,7 +62,17 @@ Public Class GridTests
     End Sub
 
     <Fact>
-    Public Sub ModTopoReadsAltitudeFromTwoTiles()
+    Public Sub ModGRNReadsAColombiaGrid()
+        Dim f As String = Path.Combine(Carpeta(), "col.asc")
+        File.WriteAllText(f, "NCOLS 3" & vbLf & "NROWS 2" & vbLf & "XLLCORNER 0" & vbLf & "YLLCORNER 0" & vbLf & "CELLSIZE 1" & vbLf & "NODATA_value -9999" & vbLf & "1 2 3" & vbLf & "4 5 6" & vbLf)
+        Dim g As New ModGRN()
+        Assert.Equal("", g.ReadGRNFromFile(f))
+        ' The first data row is the top row.
+        Assert.Equal({4.0, 6.0, 1.0, 3.0}, {CDbl(g.GetZ(1, 1)), CDbl(g.GetZ(3, 1)), CDbl(g.GetZ(1, 2)), CDbl(g.GetZ(3, 2))})
+    End Sub
+
+    ' Two tiles side by side over x 0..20, y 0..5
+    Private Shared Function Topo() As ModTopo
         Dim dir As String = Carpeta()
         Malla(Enumeraciones.TipoVariable.TipoSingle).WriteToFile(Path.Combine(dir, "t1.grd"))
         Malla(Enumeraciones.TipoVariable.TipoSingle, 10).WriteToFile(Path.Combine(dir, "t2.grd"))
@@ -70,10 +80,21 @@ Public Class GridTests
         File.WriteAllText(Path.Combine(dir, "topo.txt"), "2" & vbCrLf & "4" & vbCrLf & "0,20,2" & vbCrLf & "0,5,1" & vbCrLf & "t1.grd" & vbCrLf & "t2.grd" & vbCrLf)
         Dim t As New ModTopo()
         Assert.Empty(t.IniciaTopo(Path.Combine(dir, "topo.txt")))
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub ModTopoReadsAltitudeFromTwoTiles()
+        Dim t As ModTopo = Topo()
         Assert.Equal(2, t.NumMallas)
         Assert.Equal(438.6, t.SacaAltitud(New PointType(13.6, 4.25, 0), TipoInterpolacion.Bilineal), 4)
         Assert.Equal(104.0, t.SacaAltitud(New PointType(3.6, 1.25, 0), TipoInterpolacion.Closest), 4)
         Assert.Equal(438.6, t.SacaAltitudCargada(New PointType(13.6, 4.25, 0), TipoInterpolacion.BiCuadratic), 4)
+    End Sub
+
+    <Fact>
+    Public Sub ModTopoReadsAltitudeOnTheUpperRightCorner()
+        Assert.Equal(520.0, Topo().SacaAltitudCargada(New PointType(20, 5, 0), TipoInterpolacion.Bilineal), 4)
     End Sub
 
     <Fact>
@@ -109,5 +130,15 @@ Public Class GridTests
         Dim bajo As Color = gr.BM.GetPixel(2, 18), alto As Color = gr.BM.GetPixel(38, 2)
         Assert.NotEqual(Color.White.ToArgb(), bajo.ToArgb())
         Assert.NotEqual(bajo.ToArgb(), alto.ToArgb())
+    End Sub
+
+    <Fact>
+    Public Sub GrafGralDrawsAZeroOnALogYAxis()
+        Dim f As New Font(FontFamily.GenericSansSerif, 8)
+        Dim gr As New GraficaWELTEZO(New BoundingBox(0, 1, 0, 1), 200, 150, Color.White, f) With {.BM = New Bitmap(200, 150)}
+        Dim gh As New GraficaWELTEZO(New BoundingBox(0, 1, 0, 1), 200, 20, Color.White, f) With {.BM = New Bitmap(200, 20)}
+        Dim gv As New GraficaWELTEZO(New BoundingBox(0, 1, 0, 1), 40, 150, Color.White, f) With {.BM = New Bitmap(40, 150)}
+        Assert.Equal(0S, gr.GrafGral(gh, gv, {0, 1, 2, 3, 4}, {0, 0.1, 0.01, 0, 0.001}, 4, False, True, Color.Red, 2, Color.Gray, True))
+        Assert.Contains(Color.Red.ToArgb(), Enumerable.Range(0, 200 * 150).Select(Function(k) gr.BM.GetPixel(k Mod 200, k \ 200).ToArgb()))
     End Sub
 End Class
