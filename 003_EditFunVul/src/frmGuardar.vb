@@ -90,6 +90,7 @@ Public Class frmGuardar
                 Next
                 TempVulnerabilidad.ExportToXml(RutaGuardar, True)
                 Archivo = .FileName
+                Cambios = False
                 Principal.tsslMensaje.Text = My.Resources.MultIdioma.String133 + .FileName
                 ' Once the library is written, each FileName is cut back to the part between the
                 ' first "_" and the last "(". For example, "S_casa(g)" gives p2 = 3 and p1 = 7, so
@@ -210,8 +211,7 @@ Salir:
                     Else 'extensión TXT
                         CalcVul.WriteFvuTxt(FunVuls(CurvaEdit).Funcion, .FileName)
                     End If
-                    ' This stores the name taken before the dialog, not the path chosen in it.
-                    FunVuls(CurvaEdit).Funcion.FileName = NombreArch 'Para actualizar el nombre del archivo
+                    If .FilterIndex = 1 Then FunVuls(CurvaEdit).Funcion.FileName = .FileName 'Para actualizar el nombre del archivo
                     Principal.tsslMensaje.Text = My.Resources.MultIdioma.String138
                 End If
             End With

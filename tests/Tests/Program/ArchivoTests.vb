@@ -264,4 +264,34 @@ Public Class ArchivoTests
                         Assert.Equal({0, 0.25, 0.5}, FunVuls(0).Funcion.FVHumana.MDR)
                     End Sub)
     End Sub
+
+    <Fact>
+    Public Sub Save_Library_Clears_The_Unsaved_Changes()
+        NuevaBiblioteca()
+        NuevaFuncion("Tapia")
+        Assert.True(Cambios)
+        Durante(Sub() Programa.Clic(P.btGuardar), Una(Of frmGuardar)(Sub(f) Programa.Clic(f.lbBiblioDisco)), Dialogo(Path.Combine(Carpeta(), "mia.xml")), Mensajes("Yes"))
+        Assert.False(Cambios)
+    End Sub
+
+    <Fact>
+    Public Sub Save_Function_As_Text_Takes_The_Txt_Extension()
+        Dim d = Carpeta()
+        NuevaBiblioteca()
+        NuevaFuncion("Tapia")
+        Durante(Sub() Programa.Clic(P.btGuardar), Una(Of frmGuardar)(Sub(f) Programa.Clic(f.lbFunDisco)), Dialogo(Path.Combine(d, "tapia"), 1))
+        Assert.True(File.Exists(Path.Combine(d, "tapia.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub Save_Function_As_Xml_Under_A_New_Name_Is_Then_Used_By_The_Library()
+        Dim d = Carpeta(), Vistos As New List(Of String)
+        NuevaBiblioteca()
+        NuevaFuncion("Tapia")
+        Dim Xml = Path.Combine(d, "S_TapiaReforzada(Gal).fvu")
+        Durante(Sub() Programa.Clic(P.btGuardar), Una(Of frmGuardar)(Sub(f) Programa.Clic(f.lbFunDisco)), Dialogo(Xml))
+        Durante(Sub() Programa.Clic(P.btGuardar), Una(Of frmGuardar)(Sub(f) Programa.Clic(f.lbBiblioDisco)), Dialogo(Path.Combine(d, "mia.xml")), Mensajes("Yes", Vistos))
+        Assert.Empty(Vistos)
+        Assert.Contains("<FileName>S_TapiaReforzada(Gal).fvu</FileName>", File.ReadAllText(Path.Combine(d, "mia.xml")))
+    End Sub
 End Class
