@@ -955,10 +955,10 @@ Imports WELTEZO.RandomFunctions
                             DelemU = Beta(IM1).Value / (System.Math.Exp(-Beta(IM1).Value * m0) - System.Math.Exp(-Beta(IM1).Value * Mu(IM).Value))
                             For Id = 1 To HazardModel.NM 'Para cada intervalo de magnitud
                                 mi = m0 + (Id - 1) * DelmU
-                                ' Passing Rhipo as the disaggregation type makes this foco store
-                                ' its RFoc as DistDesagrega, which is what the distance binning
-                                ' below reads.
-                                DlogY(Id) = Epis.Focos(Ifoco).SacaRDCalaca(TipoFuente, Rrup_K1, Rrup_K2, ModAt.TipoDis, SitioActualKN, mi, TipoDistancia.Rhipo)
+                                ' Passing the run's DIST_DES as the disaggregation type makes this
+                                ' foco store that distance as DistDesagrega, which is what the
+                                ' distance binning below reads.
+                                DlogY(Id) = Epis.Focos(Ifoco).SacaRDCalaca(TipoFuente, Rrup_K1, Rrup_K2, ModAt.TipoDis, SitioActualKN, mi, HazardModel.DIST_DES)
                                 ' The intensity distribution depends on magnitude but not on the
                                 ' intensity level, so it is built once per magnitude and reused
                                 ' for every Ir.
@@ -985,13 +985,15 @@ Imports WELTEZO.RandomFunctions
                                             ' Truncation level in dispersions for each epsilon
                                             ' branch. Neps = 3 gives 1.0, 1.5 and 2.0.
                                             sigmau = 1 + (Ieps - 1) * 0.5
-                                            ' The distribution is cut at Central * exp(sigmau *
-                                            ' Dispersion) before ProbEx is asked again, so each
-                                            ' Pygeps column uses its own upper bound.
-                                            PMY(Id).Truncada = True
-                                            PMY(Id).Xmin = 0
-                                            PMY(Id).Xmax = PMY(Id).Central * System.Math.Exp(sigmau * PMY(Id).Dispersion)
-                                            DPyg1 = PMY(Id).ProbEx(Ylogy)
+                                            ' A copy of the distribution is cut at Central *
+                                            ' exp(sigmau * Dispersion) before ProbEx is asked
+                                            ' again, so each Pygeps column uses its own upper
+                                            ' bound and PMY(Id) stays untruncated.
+                                            Dim PMYeps As VariableAleatoria = PMY(Id)
+                                            PMYeps.Truncada = True
+                                            PMYeps.Xmin = 0
+                                            PMYeps.Xmax = PMYeps.Central * System.Math.Exp(sigmau * PMYeps.Dispersion)
+                                            DPyg1 = PMYeps.ProbEx(Ylogy)
                                             Pygeps(Id, Ieps) = DPyg1 * Pyg1
                                         Next
                                     End If

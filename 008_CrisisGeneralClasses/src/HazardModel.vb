@@ -40,7 +40,7 @@ Public Class HazardModel
     Public FACT_MIN As Double = 5.0                            'Min. factor to asign weight to particular attenuation tables
     Public DIST_MIN As Double = 11.0                           'Min. dist. factor to asign weight to particular attenuation tables in areas near to sources
     Public RMAX As Double = 500.0
-    Public DIST_DES As TipoDistancia = TipoDistancia.DistanciaEpicentral
+    Public Shared DIST_DES As TipoDistancia = TipoDistancia.DistanciaEpicentral
     Public MAPA As New Clases.Mapita                           'object to deal with the coast line map data
     Public MALLA As New Clases.MallaCalculo
     Public COORDCIUD As New Clases.Lista
@@ -537,12 +537,12 @@ Public Class HazardModel
                                 EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(3, tris(I2).Vertice(3))
                             Case TipoSource.Linea
                                 EST(NTOT + NTRI1).Foco.Centroide = sg(I2).Centroide
-                                EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(1, tris(I2).Vertice(1))
-                                EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(2, tris(I2).Vertice(2))
+                                EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(1, sg(I2).P1)
+                                EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(2, sg(I2).P2)
                             Case TipoSource.Punto
                                 EST(NTOT + NTRI1).Foco.Centroide = ptokn(I2)
-                                EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(1, tris(I2).Vertice(1))
-                                EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(2, tris(I2).Vertice(2))
+                                EST(NTOT + NTRI1).RegTri.Vertices.AddVertice(1, ptokn(I2))
+                                ' One vertex only: a point gives one triangle, and RegTri.Tri holds one.
                         End Select
                         EST(NTOT + NTRI1).RegTri.Triangula()
 

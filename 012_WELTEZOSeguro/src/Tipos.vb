@@ -234,7 +234,7 @@ Public Class CabezaPoliza
             Select Case Tipo
                 Case TiposPoliza.Independientes
                     Return CDbl(0)
-                Case TiposPoliza.SemiAgrupadas, TiposPoliza.Agrupadas
+                Case TiposPoliza.SemiAgrupadas, TiposPoliza.Agrupadas, TiposPoliza.Generica
                     Return BrutaANeta(Me.Capas(Me.NumCapas).Limite, QuienPaga.Asegurador)
             End Select
         End Get

@@ -165,7 +165,7 @@ Public Class ResultadosCapra
         PrintLine(file, "  ")
         PrintLine(file, "  ")
         PrintLine(file, "Escenarios críticos")
-        PrintLine(file, " N   Esc   Tmp     Frec      E(P)    Nombre")
+        PrintLine(file, " N   Tmp   Esc     Frec      E(P)    Nombre")
         ' At most five worst scenarios are listed. The limit comes from PeoresFisica even for
         ' Humana, so PeoresHumana needs at least that many entries or Item throws.
         Dim LastElement As Integer = Math.Min(5, PeoresFisica.Count)

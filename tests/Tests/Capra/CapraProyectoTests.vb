@@ -183,6 +183,20 @@ Public Class CapraProyectoTests
     End Sub
 
     <Fact>
+    Public Sub Res_File_Lists_Critical_Scenarios_Under_Their_Headings()
+        Dim dir = Carpeta()
+        Dim rc As New ResultadosCapra(0, 0)
+        rc.PeoresFisica.Add(New ResultadosEscenarioParciales(New PerdidaColectivaMultiple, 0.01, "E7", 7, 2))
+        rc.EscribeResultados(Path.Combine(dir, "run"), ClaseDePerdida.Fisica)
+        Dim lineas = File.ReadAllLines(Path.Combine(dir, "run_Fisica.res"))
+        Dim cab = lineas(lineas.Length - 2).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim fila = lineas(lineas.Length - 1).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal(7, CInt(fila(Array.IndexOf(cab, "Esc"))))
+        Assert.Equal(2, CInt(fila(Array.IndexOf(cab, "Tmp"))))
+        Directory.Delete(dir, True)
+    End Sub
+
+    <Fact>
     Public Sub XmlRW_Capra_Writes_And_Reads_Nested_Map()
         Dim archivo = Path.Combine(Path.GetTempPath(), "capra_xmlrw_" & Guid.NewGuid().ToString("N") & ".xml")
         Dim xml As New WELTEZO.Capra.xmlRW()

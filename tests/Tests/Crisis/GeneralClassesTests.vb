@@ -90,6 +90,53 @@ Public Class GeneralClassesTests
         Assert.Equal(9, HazardModel.NM)
     End Sub
 
+    ' Rates at the SitioKN site after ValidarDatos has read the table of the run.
+    Private Shared Function Tasas(hm As HazardModel, neps As Integer, fileEps As Short, fileDes As Short) As HazardResults
+        Assert.True(hm.ValidarDatos(New ListBox))
+        Dim epis As New SubRecursiva
+        epis.ObtieneFocos(hm.Reg(1), SitioKN(hm), hm.RMAX, hm.FACT_MIN, 5)
+        Return hm.Reg(1).GetPoissonRates(SitioKN(hm), hm.Ospec, hm.AttMod(1), epis, neps, hm.CalculaMallaDesagregacion(), fileEps, fileDes)
+    End Function
+
+    <Fact>
+    Public Sub Epsilon_Columns_Leave_The_Untruncated_Column_Alone()
+        Dim hm As HazardModel = LeeCorrida()
+        Dim sin As HazardResults = Tasas(hm, 3, 0, 0)
+        Dim con As HazardResults = Tasas(hm, 3, 1, 0)
+        For i As Integer = 1 To 5
+            Assert.Equal(sin.AnuEsp(i, 1, 0), con.AnuEsp(i, 1, 0), 12)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Disaggregation_Bins_By_The_Distance_Type_Of_The_Run()
+        ' The run names no distance type, so it is epicentral: foci 20 km under the site fall in the
+        ' bins below 18 km (6 bins of 300/99 km), where no hypocentral distance can.
+        Dim hm As HazardModel = LeeCorrida()
+        Assert.Equal(TipoDistancia.Repi, HazardModel.DIST_DES)
+        Dim r As HazardResults = Tasas(hm, 0, 0, 1)
+        Dim cerca As Double = 0
+        For j As Integer = 1 To 6
+            For m As Integer = 1 To HazardModel.NmDes - 1 : cerca += r.Desagrega(1, m, j, 1) : Next
+        Next
+        Assert.True(cerca > 0)
+    End Sub
+
+    <Fact>
+    Public Sub Event_Set_Of_Line_And_Point_Sources_Takes_Their_Own_Geometry()
+        Dim hm As HazardModel = LeeCorrida()
+        hm.Reg(1).TipoFuente = TipoSource.Linea
+        Dim est() As EscenarioSismico = hm.GeneraRegionesTriangularesNuevo(1)
+        ' 3 segments split in 4: the first piece runs from the first vertex a quarter of the way to the second.
+        Assert.Equal(12, UBound(est))
+        Assert.Equal(-99.5, est(1).RegTri.Vertices.Vertice(1).x, 9)
+        Assert.Equal(-99.25, est(1).RegTri.Vertices.Vertice(2).x, 9)
+        hm.Reg(1).TipoFuente = TipoSource.Punto
+        est = hm.GeneraRegionesTriangularesNuevo(1)
+        Assert.Equal(4, UBound(est))
+        Assert.Equal(est(4).Foco.Centroide.x, est(4).RegTri.Vertices.Vertice(1).x)
+    End Sub
+
     <Fact>
     Public Sub ParamJB_Point_Source_Distances()
         Dim sitio As New PointType(0, 0, 0)

@@ -1,4 +1,5 @@
 Imports WELTEZO.LossFunctions
+Imports WELTEZO.Seguro
 
 Public Class LossFunctionsTests
     ' A hazard whose scenarios each hold one loss (total = retained) of the given mean/sigma on 100 of exposure.
@@ -103,6 +104,18 @@ Public Class LossFunctionsTests
         Assert.Equal(3, am.PrimaEdificio(2).Total, 12)
         Assert.Equal(2, am.PrimaEdificio(2).Retenida, 12)
         Assert.Equal(0, am.PrimaEdificio(1).Total)
+    End Sub
+
+    <Fact>
+    Public Sub AplicaCapas_Certain_Loss_Is_Exposed_Up_To_The_Insurers_Share()
+        Dim pol As New CabezaPoliza(TiposPoliza.Agrupadas, "P1", False)
+        Dim c As Capa
+        c.Llena(1000000, 50, 30, 0)
+        pol.AgregaCapa(c)
+        Dim porCapa() As Double = Nothing
+        Dim neta = New PerdidaIndividual(650000, 0, 1000000, 0, 0).AplicaCapas(pol, porCapa)
+        ' The insurer's 30 % of the 1e6 limit.
+        Assert.Equal(300000, neta.ValorExpuesto, 6)
     End Sub
 
     <Fact>
