@@ -208,10 +208,10 @@ Salir:
                     ' other entry writes text.
                     If .FilterIndex = 1 Then 'extensión WELTEZO
                         FunVuls(CurvaEdit).Funcion.ExportToXml(.FileName)
+                        FunVuls(CurvaEdit).Funcion.FileName = .FileName 'Para actualizar el nombre del archivo
                     Else 'extensión TXT
                         CalcVul.WriteFvuTxt(FunVuls(CurvaEdit).Funcion, .FileName)
                     End If
-                    If .FilterIndex = 1 Then FunVuls(CurvaEdit).Funcion.FileName = .FileName 'Para actualizar el nombre del archivo
                     Principal.tsslMensaje.Text = My.Resources.MultIdioma.String138
                 End If
             End With
