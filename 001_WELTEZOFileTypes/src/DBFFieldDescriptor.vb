@@ -43,9 +43,9 @@ Public Class DBFFieldDescriptor
   End Sub
 
   Friend Sub Escribe(ByVal fs As FileStream)
-    ' This writer encodes chars as UTF-8, so exactly 32 bytes are written only when the name and
-    ' type are ASCII.
-    Dim bw As New BinaryWriter(fs)
+    ' This writer encodes chars as ISO-8859-1, one byte each, so exactly 32 bytes are written.
+    ' Characters outside that set are written as "?".
+    Dim bw As New BinaryWriter(fs, Encoding.GetEncoding("iso-8859-1"))
 
     bw.Write(FieldName)
     bw.Write(FieldType)
