@@ -315,9 +315,9 @@ Public Class GridHeader
     ' range.
     sr.WriteLine("DSAA")
     sr.WriteLine(Nx.ToString + "   " + Ny.ToString)
-    sr.WriteLine(Xlo.ToString + "   " + Xhi.ToString)
-    sr.WriteLine(Ylo.ToString + "   " + Yhi.ToString)
-    sr.WriteLine(Zlo.ToString + "   " + Zhi.ToString)
+    sr.WriteLine(Xlo.ToString(System.Globalization.CultureInfo.InvariantCulture) + "   " + Xhi.ToString(System.Globalization.CultureInfo.InvariantCulture))
+    sr.WriteLine(Ylo.ToString(System.Globalization.CultureInfo.InvariantCulture) + "   " + Yhi.ToString(System.Globalization.CultureInfo.InvariantCulture))
+    sr.WriteLine(Zlo.ToString(System.Globalization.CultureInfo.InvariantCulture) + "   " + Zhi.ToString(System.Globalization.CultureInfo.InvariantCulture))
   End Sub
 
   ''' <summary>Genera una copia profunda del encabezado</summary>
@@ -430,19 +430,19 @@ Public Class GridHeader
 
     RawStr = sr.ReadLine
     partes = RawStr.Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
-    mvarXlo = Double.Parse(partes(0))
-    mvarXhi = Double.Parse(partes(1))
+    mvarXlo = Double.Parse(partes(0), System.Globalization.CultureInfo.InvariantCulture)
+    mvarXhi = Double.Parse(partes(1), System.Globalization.CultureInfo.InvariantCulture)
 
     RawStr = sr.ReadLine
     ' Only this line also splits on tabs.
     partes = RawStr.Split(New Char() {" "c, vbTab, ","c}, StringSplitOptions.RemoveEmptyEntries)
-    mvarYlo = Double.Parse(partes(0))
-    mvarYhi = Double.Parse(partes(1))
+    mvarYlo = Double.Parse(partes(0), System.Globalization.CultureInfo.InvariantCulture)
+    mvarYhi = Double.Parse(partes(1), System.Globalization.CultureInfo.InvariantCulture)
 
     RawStr = sr.ReadLine
     partes = RawStr.Split(New Char() {" "c, ","c}, StringSplitOptions.RemoveEmptyEntries)
-    mvarZlo = Double.Parse(partes(0))
-    mvarZhi = Double.Parse(partes(1))
+    mvarZlo = Double.Parse(partes(0), System.Globalization.CultureInfo.InvariantCulture)
+    mvarZhi = Double.Parse(partes(1), System.Globalization.CultureInfo.InvariantCulture)
 
     mvarVersion = VersionesGRNSoportadas.Surfer6ASCII
 
