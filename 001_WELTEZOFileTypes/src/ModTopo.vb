@@ -76,7 +76,7 @@ Imports Crisis.Geometry
     End If
     ' Relative tile paths in the list file are resolved against the folder of the list file
     ' itself.
-    Dim ruta As String = System.IO.Path.GetDirectoryName(Arch) + "\"
+    Dim ruta As String = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(Arch)) + "\"
     Dim unit As Integer = FreeFile()
     Try
       Dim alguno As Boolean = False
@@ -129,8 +129,11 @@ Imports Crisis.Geometry
         If File.Exists(Archivo) Then
           Dim Header As GridHeader
           Dim stFile As FileStream = New FileStream(Archivo, FileMode.Open, FileAccess.Read)
-          Header = Global.WELTEZO.FileTypes.GridHeader.Read(stFile)
-          stFile.Close()
+          Try
+            Header = Global.WELTEZO.FileTypes.GridHeader.Read(stFile)
+          Finally
+            stFile.Close()
+          End Try
           ' CorrigeEncabezado rewrites the version of custom binary headers to the group's type
           ' before the size check below reads it.
           Dim resultados As ArrayList = CorrigeEncabezado(Header, Archivo)
@@ -186,8 +189,8 @@ Imports Crisis.Geometry
   ''' Tiles are numbered row by row from the lower-left corner, with the general header's Nx and Ny
   ''' as tile counts per axis. Example: Xlo=0, Xhi=1000, Nx=4 gives tiles 250 wide; x=600 gives
   ''' column 3, and in row 2 the tile number is (2-1)*4+3 = 7. A site on the right or upper edge
-  ''' (x = Xhi or y = Yhi) falls in the last column or row. The result is not range-checked;
-  ''' callers must test it.
+  ''' (x = Xhi or y = Yhi) falls in the last column or row. A site west or east of the tile set
+  ''' gives 0; otherwise the result is not range-checked, and callers must test it.
   ''' </summary>
   Public Function SacaNumeroDeMalla(ByVal Sitio As PointType) As Integer
     ' 0. Saca cuadrículas cuadrícula
@@ -201,6 +204,7 @@ Imports Crisis.Geometry
     Dim yPos As Integer = CInt(Int((Sitio.y - mvarCabeza.Ylo) / mody + 1))
     If Sitio.x = mvarCabeza.Xhi Then xPos = mvarCabeza.Nx
     If Sitio.y = mvarCabeza.Yhi Then yPos = mvarCabeza.Ny
+    If xPos < 1 Or xPos > mvarCabeza.Nx Then Return 0
     ' 3. Se calcula a qué malla corresponde esta cuadrícula
     Return (yPos - 1) * mvarCabeza.Nx + xPos
   End Function
@@ -268,7 +272,7 @@ Imports Crisis.Geometry
   ''' </summary>
   Public Function SacaAltitudCargada(ByVal Sitio As PointType, ByVal Metodo As TipoInterpolacion) As Double
     Dim NumeroDeMalla As Integer = Me.SacaNumeroDeMalla(Sitio)
-    If NumeroDeMalla = Me.mvarCurrentGridNumber Then
+    If NumeroDeMalla = Me.mvarCurrentGridNumber AndAlso NumeroDeMalla > 0 Then
     Else
       If NumeroDeMalla <= 0 Or NumeroDeMalla > mvarNumeroDeArchivos Then Return Double.NaN
       If mvarMallas(NumeroDeMalla).Archivo = "" Then Return Double.NaN
