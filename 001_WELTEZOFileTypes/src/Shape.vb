@@ -229,12 +229,12 @@ Imports WELTEZO.FileTypes.Enumeraciones
     Private Function OpenReadOpenWrite(ByVal Archivo As String, ByVal Modo As System.IO.FileAccess) As Boolean
         Dim ArchDBF As String, ArchSHP As String, ArchSHX As String
         Dim ArchivoBase As String = ""
-        ' Only .dbf and .shp are stripped from the name. Any other extension stays part of the
+        ' Only .dbf, .shp and .shx are stripped from the name. Any other extension stays part of the
         ' base.
         Dim ExtFile As String = LCase(System.IO.Path.GetExtension(Archivo))
-        If ExtFile = ".dbf" Or ExtFile = ".shp" Then
-            ArchivoBase = System.IO.Path.GetDirectoryName(Archivo) & _
-                    "\" & System.IO.Path.GetFileNameWithoutExtension(Archivo)
+        If ExtFile = ".dbf" Or ExtFile = ".shp" Or ExtFile = ".shx" Then
+            ArchivoBase = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Archivo), _
+                    System.IO.Path.GetFileNameWithoutExtension(Archivo))
         Else
             ArchivoBase = Archivo
         End If
@@ -259,6 +259,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
         fsSHP = New FileStream(ArchSHP, FileMode.Open, FileAccess.Read)
         fsSHX = New FileStream(ArchSHX, FileMode.Open, FileAccess.Read)
         fsDBF = New FileStream(ArchDBF, FileMode.Open, Modo)
+        Try
 
 
         'Lectura de cabeceras y del campo
@@ -319,6 +320,10 @@ Imports WELTEZO.FileTypes.Enumeraciones
         'Los lee
         Me.LeeRecordSHP(1)
         Me.LeeRecordDBF(1)
+        Catch
+            fsSHP.Close() : fsSHX.Close() : fsDBF.Close()
+            Throw
+        End Try
 
         ' FileName returns this base, directory included.
         BaseFile = ArchivoBase
@@ -405,6 +410,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
         'Inicializamos el Hashtable donde se guarda la correspondencia
         'nombre de campo-posición
         mvarIndex = New Hashtable()
+        Campos = Nothing
 
         For i = 1 To NCampos
             AddCampo(newCampo(i).Nombre, newCampo(i).FieldType, _
@@ -648,7 +654,6 @@ Imports WELTEZO.FileTypes.Enumeraciones
         Dim Cadena() As Char
         Dim CadenaConversor As String
         Dim NumCampo As Integer
-        Dim kk As Byte
 
         ' In Output mode this shows a message and returns, leaving RecordDBF and CurrentRecord
         ' unchanged.
@@ -656,14 +661,9 @@ Imports WELTEZO.FileTypes.Enumeraciones
             MsgBox("Trying to read in a DB file opened in create mode. No record was read", MsgBoxStyle.Critical)
             Return
         End If
-        kk = HeaderDBF.LangDriver
-        ' When the language driver byte is 89 (&H59, the value both DBFHeader constructors
-        ' store), text is read as UTF-8; any other value uses UTF-7.
-        If kk = 89 Then
-            Bw = New BinaryReader(fsDBF, Text.Encoding.UTF8)
-        Else
-            Bw = New BinaryReader(fsDBF, Text.Encoding.UTF7)
-        End If
+        ' Whatever the language driver byte, text is read one byte per character with the
+        ' culture's ANSI code page, as WriteRecordDBF writes it.
+        Bw = New BinaryReader(fsDBF, Text.Encoding.GetEncoding(Globalization.CultureInfo.CurrentCulture.TextInfo.ANSICodePage))
         ' A new array of NumCampos + 1 slots replaces the previous values, with slot 0 unused.
         mvarRecordDBF.mvarValor = New Object(NumCampos) {}
         mvarCurrentRecord = index
@@ -701,12 +701,12 @@ Imports WELTEZO.FileTypes.Enumeraciones
 
         fsSHP.Position = Posicion
         mvarCurrentRecord = index
-        ' The shape type from the file header picks the reader. Types 3 and 5 share one
+        ' The shape type from the file header picks the reader. Types 3, 5, 23 and 25 share one
         ' reader, and 13 and 15 share another.
         Select Case HeaderSHP.ShapeType
             Case 1
                 mvarRecordSHP.LeePoint(fsSHP)
-            Case 3, 5
+            Case 3, 5, 23, 25
                 mvarRecordSHP.LeePolygonPolyLine(fsSHP)
             Case 8
                 mvarRecordSHP.LeeMultiPoint(fsSHP)
@@ -772,14 +772,14 @@ Imports WELTEZO.FileTypes.Enumeraciones
         Dim cadena As String = CStr(Me.mvarRecordDBF(index))
 
         ' For numeric types, or when forced, a blank value returns Integer 0 and any other
-        ' value returns a Double from CDbl, which follows the current culture. Callers should
+        ' value returns a Double parsed with the invariant culture. Callers should
         ' pass the result through CDbl rather than cast it. Other types return the raw padded
         ' string.
         If (Campos(index).FieldType = "N"c Or Campos(index).FieldType = "F"c) Or forceNumericResult Then
             If Trim(cadena) = "" Then
                 Return 0
             Else
-                Return CDbl(cadena)
+                Return Double.Parse(cadena, Globalization.CultureInfo.InvariantCulture)
             End If
         Else
             Return cadena
@@ -806,7 +806,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
             If Trim(cadena) = "" Then
                 Return 0
             Else
-                Return CDbl(cadena)
+                Return Double.Parse(cadena, Globalization.CultureInfo.InvariantCulture)
             End If
         Else
             Return cadena
@@ -1040,10 +1040,11 @@ Imports WELTEZO.FileTypes.Enumeraciones
                 End If
                 ' N fields are rounded to DecimalCount but written with only the digits
                 ' ToString gives, so 2.5 with 2 decimals is written as 2.5. Math.Round rounds
-                ' halves to even, so 0.125 with 2 decimals becomes 0.12. ToString here and
-                ' Format below follow the current culture's decimal separator.
+                ' halves to even, so 0.125 with 2 decimals becomes 0.12. Here and below the
+                ' decimal separator is a point whatever the culture, as GetCurrentValueOfField
+                ' reads it.
                 numericValue = Math.Round(CDbl(Value), Me.Campos(NCampo).DecimalCount)
-                cadenaSalida = Trim(numericValue.ToString())
+                cadenaSalida = Trim(numericValue.ToString(Globalization.CultureInfo.InvariantCulture))
             Case "F"c
                 If Trim(CStr(Value)) = "" Then
                     Value = "0"
@@ -1054,7 +1055,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
                 For NumCampo = 1 To CInt(Campos(NCampo).DecimalCount)
                     ceros &= "0"
                 Next NumCampo
-                cadenaSalida = Format(CDbl(Value), ceros)
+                cadenaSalida = CDbl(Value).ToString(ceros, Globalization.CultureInfo.InvariantCulture)
             Case Else
                 If Trim(CStr(Value)) = "" Then
                     Value = "0"
@@ -1459,7 +1460,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
         Private FreeRecordThread As Integer, MultiUser As Long
         Private MDXFlag As Byte
         ''' <summary>
-        ''' This is Friend so that LeeRecordDBF can choose the text encoding.
+        ''' Kept as read and written back; LeeRecordDBF reads text the same way whatever it holds.
         ''' </summary>
         Friend LangDriver As Byte
         Private Reserved_2 As Short
@@ -1507,7 +1508,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
             Me.NumRecords = 0 : Me.HeaderStructureLength = 0
             Me.RecordLength = 0 : Me.Reserved_1 = 0 : Me.IncTransaction = 0
             Me.EncrFlag = 0 : Me.FreeRecordThread = 0 : Me.MultiUser = 0
-            ' &H59 is 89, the value LeeRecordDBF reads as UTF-8.
+            ' &H59 is 89, the language driver byte every file made here carries.
             Me.MDXFlag = 0 : Me.LangDriver = &H59 : Me.Reserved_2 = 0
         End Sub
 
@@ -1807,7 +1808,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
                 For j = 1 To ObjSUB.NumPoints
                     Punto = Raster(1).SacaIndices(ObjSUB.Point(j).Posicion, TipoInterpolacion.LowerBounds)
                     For k = 1 To NumPuntos
-                        ZSI = CDbl(RecordDBF(indCampo(k))) * ObjSUB.Point(j).Peso
+                        ZSI = CDbl(Me.GetCurrentValueOfField(indCampo(k), True)) * ObjSUB.Point(j).Peso
                         ZSI_1 = CDbl(Raster(k).GetZ(Punto.X, Punto.Y))
                         ' Each weighted value is added to what the node already holds.
                         Raster(k).SetZValue(Punto.X, Punto.Y, ZSI + ZSI_1)
@@ -1915,7 +1916,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
                     Rec = New DBFRecord(True, sh.NumCampos)
                     Rec = sh.SacaAtributo(Punto)
                     For a = 1 To nombreCampos.Count
-                        valor = CDbl(Rec(indCampo(a)))
+                        valor = CDbl(sh.GetCurrentValueOfField(indCampo(a), True))
                         Grilla(a).SetZValue(i, j, valor)
                     Next
                 End If
@@ -2005,13 +2006,14 @@ Imports WELTEZO.FileTypes.Enumeraciones
             Indices = Salida.SacaIndices(CSng(MiPunto.x), CSng(MiPunto.y), TipoInterpolacion.Closest)
             'Hace el rebanado de la fórmula. Tiene en cuenta que el
             'campo cargado en ColRegDBF es vat
-            ValorLeidoSingle = CSng(RecordDBF.mvarValor(NumCampo)) / FactorDivisivo
+            ValorLeidoSingle = CSng(GetCurrentValueOfField(NumCampo, True)) / FactorDivisivo
 
             Select Case Operac
                 Case "SUMA" : Salida.AddToPoint(Indices.X, Indices.Y, ValorLeidoSingle)
                 Case "PROMEDIO"
                     ValorAcumulado = CSng(Salida.GetPoint(Indices.X, Indices.Y))
                     TempSingle = (ValorAcumulado * procesa(Indices.X, Indices.Y) + ValorLeidoSingle) / (procesa(Indices.X, Indices.Y) + 1)
+                    Salida.AddToPoint(Indices.X, Indices.Y, TempSingle - ValorAcumulado)
                     procesa(Indices.X, Indices.Y) = procesa(Indices.X, Indices.Y) + 1
             End Select
         Next i
