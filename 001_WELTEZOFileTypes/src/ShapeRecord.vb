@@ -219,7 +219,7 @@ Imports System.Net
 
    Function InsideShapePolygon(ByVal Sitio As PointType) As Boolean
       Select Case Me.mvarType
-         Case TiposShape.PolygonZ, TiposShape.Polygon
+         Case TiposShape.PolygonZ, TiposShape.Polygon, TiposShape.PolygonM
          Case Else
             Return False
       End Select
@@ -356,7 +356,8 @@ Imports System.Net
 
       Select Case mvarType
          Case TiposShape.Polygon, TiposShape.PolyLine, _
-              TiposShape.PolygonZ, TiposShape.PolyLineZ
+              TiposShape.PolygonZ, TiposShape.PolyLineZ, _
+              TiposShape.PolygonM, TiposShape.PolyLineM
 
             ' With Part > 0, Vertex is 1-based within that part; with Part 0, it is 1-based over
             ' the whole record. Point types ignore Part.
@@ -435,10 +436,17 @@ Imports System.Net
          ReDim Preserve mvarM(Last)
          mvarM(Last) = M
 
-         mvarZmin = Math.Min(Me.mvarZmin, P.z)
-         mvarZmax = Math.Max(Me.mvarZmax, P.z)
-         mvarMmin = Math.Min(Me.mvarMmin, M)
-         mvarMmax = Math.Max(Me.mvarMmax, M)
+         If Last = 0 Then
+            mvarZmin = P.z
+            mvarZmax = P.z
+            mvarMmin = M
+            mvarMmax = M
+         Else
+            mvarZmin = Math.Min(Me.mvarZmin, P.z)
+            mvarZmax = Math.Max(Me.mvarZmax, P.z)
+            mvarMmin = Math.Min(Me.mvarMmin, M)
+            mvarMmax = Math.Max(Me.mvarMmax, M)
+         End If
       End If
 
    End Sub
