@@ -95,9 +95,11 @@ Public Class claseRegion
                     Next
                     ReDim Preserve rn(p)(ix - 1)
 
-                    Dim gp As Drawing2D.GraphicsPath = New Drawing2D.GraphicsPath()
-                    gp.AddPolygon(rn(p))
-                    Dim rgn As Region = New Region(gp)
+                    Dim rgn As Region
+                    Using gp As Drawing2D.GraphicsPath = New Drawing2D.GraphicsPath()
+                        gp.AddPolygon(rn(p))
+                        rgn = New Region(gp)
+                    End Using
 
                     ' A record copy and its region are appended together, one pair per part, so
                     ' index i in both lists refers to the same part.
@@ -106,7 +108,7 @@ Public Class claseRegion
                     props.mvarRecDBF.Add(rd)
                     props.mvarRegiones.Add(rgn)
                 Catch ex As Exception
-
+                    errores.Add("No se pudo cargar la parte " & p & " del registro " & h & ": " & ex.Message)
                 End Try
             Next
 
