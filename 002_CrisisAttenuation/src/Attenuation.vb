@@ -494,9 +494,10 @@ Imports System.IO
 							For I As Integer = 1 To NMag
 								For L As Integer = 1 To NRaD
 									M2 = br.ReadDouble
+									If M2 = 0 Then M2 = 1.0E-20
 									If M2 < 0 Then
 										lista.Add("Negative value found in attenuation table. J, K, L = " & J & ", " & I & ", " & L)
-										Acel(J).Valor(I, L) = 1.0E-20
+										Acel(J).Valor(I, L) = Math.Log(1.0E-20)
 									Else
 										' The file holds linear values; logs are taken here, as in
 										' the text reader.
@@ -756,11 +757,11 @@ Imports System.IO
 			If MinimoOK Then
 				' Returns the lower index of the interpolation pair. Periods outside the table use
 				' the end pair, so Calaca extrapolates linearly in T. At or above the last period
-				' the lower index is NumPeriodos - 1, which keeps ITinf + 1 inside the table.
+				' the lower index is NumPeriodos - 1, never below 1; Calaca keeps ITsup inside the table.
 				' Periodos must ascend.
 				SacaPeriodosInterpolacion = 1
 			ElseIf Tdeseado >= Periodos(NumPeriodos) Then
-				SacaPeriodosInterpolacion = NumPeriodos - 1
+				SacaPeriodosInterpolacion = Math.Max(NumPeriodos - 1, 1)
 			Else
 				For I = 2 To NumPeriodos
 					If Periodos(I) > Tdeseado Then
@@ -1268,11 +1269,11 @@ Imports System.IO
 
 		Public Function CalYOUNGS(ByVal Mag As Double, ByVal RRup As Double, ByVal H As Double, ByVal I As Integer, ByVal Parametros() As Double) As VariableAleatoria
 			Dim RR As Double, ln As Double
-			Dim Factor As Double = Parametros(2)
+			Dim Factor As Double = Parametros(1)
 			' Any value other than 0 or 1 leaves ln at 0, so Central becomes 981 and Dispersion 0.
-			Select Case Parametros(1)	' 0=interface, 1=intraslab
+			Select Case Parametros(2)	' 0=rock, 1=soil
 				Case 0
-					' TABLE 6 and TABLE 4 of YOUNGS (1997 SRL for interface)
+					' TABLE 6 and TABLE 4 of YOUNGS (1997 SRL for rock)
 					RR = RRup + 1.7818 * Math.Exp(0.554 * Mag)
 					ln = 0.2418 + 1.414 * Mag + Coef_1(I) + Coef_2(I) * ((10 - Mag) ^ 3) + _
 					Coef_3(I) * Math.Log(RR) + 0.00607 * H + 0.3846 * Factor
@@ -1280,7 +1281,7 @@ Imports System.IO
 					' * 7 = 0.75 at magnitude 7, and 0.65 from magnitude 8 up.
 					CalYOUNGS.Dispersion = Coef_4(I) + Coef_5(I) * Math.Min(Mag, 8)
 				Case 1
-					' TABLE 7 and TABLE 5 of YOUNGS (1997 SRL for intraslab)
+					' TABLE 7 and TABLE 5 of YOUNGS (1997 SRL for soil)
 					RR = RRup + 1.097 * Math.Exp(0.617 * Mag)
 					ln = -0.6687 + 1.438 * Mag + Coef_B1(I) + Coef_B2(I) * ((10 - Mag) ^ 3) + _
 					Coef_B3(I) * Math.Log(RR) + 0.00648 * H + 0.3643 * Factor
@@ -1394,9 +1395,11 @@ Imports System.IO
 				' 981 converts g to cm/s/s.
 				CalABSI.Central = Math.Exp(ln) * 981
 			Else
-				' Deep soil adds a term in ln(rock value in g + Coef_C5), using this period's own
-				' rock value.
-				V30 = Coef_10(M1) + Coef_11(M1) * Math.Log(Math.Exp(ln) + Coef_C5(M1))
+				' Deep soil adds a term in ln(rock value in g + Coef_C5), using the rock value at
+				' the first period as the peak value.
+				Dim ParRoca() As Double = CType(Parametros.Clone(), Double())
+				ParRoca(3) = 0
+				V30 = Coef_10(M1) + Coef_11(M1) * Math.Log(CalABSI(Mag, RRUP, 1, ParRoca).Central / 981 + Coef_C5(M1))
 				ln = ln + V30
 				CalABSI.Central = Math.Exp(ln) * 981
 			End If
