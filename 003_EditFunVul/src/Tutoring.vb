@@ -90,6 +90,7 @@ Partial Public Class Tutoring
     Delegate Sub TmpExpEdicion()
     Delegate Sub TmpCollEdicion()
     Private Delegate Sub TmpShowPrincipalWIN()
+    Private Delegate Function TmpActualAreas() As Boolean
 #End Region
 
 #Region "Objetos"
@@ -139,8 +140,8 @@ Partial Public Class Tutoring
         ' Control areas are measured on the form's own thread when this call comes from another
         ' thread.
         If ObjBus.Ventana.InvokeRequired Then
-            Dim Tmp As New TmpMoverMouseControl(AddressOf ObjBus.ActualAreas)
-            ObjBus.Ventana.Invoke(Tmp)
+            Dim Tmp As New TmpActualAreas(AddressOf ObjBus.ActualAreas)
+            If Not CBool(ObjBus.Ventana.Invoke(Tmp)) Then Return False
         ElseIf Not ObjBus.ActualAreas Then
             Return False
         End If
@@ -185,7 +186,10 @@ Partial Public Class Tutoring
         ' With Volver = 0 the cursor stays on the clicked control.
         If Volver <> 0 Then
             Resp = MoverMouse(Puntero.X, Puntero.Y, Vel)
-            If Not Resp Then Return Resp
+            If Not Resp Then
+                NoDeactive = False
+                Return Resp
+            End If
         End If
         Win.HwndActivarVentana(TmpH)
         ' This is cleared only after focus has been handed back to the remembered window.
@@ -204,7 +208,7 @@ Partial Public Class Tutoring
         ' These routines run on a new thread, so the click is marshalled to the form's thread
         ' whenever the form reports it is required.
         If Principal.InvokeRequired Then
-            Dim Tmp As New TmpMostrarPass(AddressOf MostrarPass)
+            Dim Tmp As New TmpMostrarPass(AddressOf MostrarPassDir)
             Principal.Invoke(Tmp)
         ElseIf Principal.cbUserID.Enabled And Principal.cbUserID.Visible Then
             Principal.cbUserID.Checked = True
