@@ -92,8 +92,11 @@ Public Class frmAyuda
     End Sub
 
     Private Sub frmAyuda_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' Closing is cancelled so the form is only hidden and can be shown again.
-        e.Cancel = True
+        ' Closing is cancelled, unless Windows shuts down or the application exits, so the form
+        ' is only hidden and can be shown again.
+        If e.CloseReason <> System.Windows.Forms.CloseReason.WindowsShutDown AndAlso e.CloseReason <> System.Windows.Forms.CloseReason.ApplicationExitCall Then
+            e.Cancel = True
+        End If
         CerrarVentana()
     End Sub
 
@@ -137,6 +140,7 @@ Public Class frmAyuda
             AddHandler Controls.Item(i).KeyPress, AddressOf frmAyuda_KeyPress
             If Not IsNothing(Me.Controls(i).Controls) Then
                 For j = 0 To Me.Controls(i).Controls.Count - 1
+                    AddHandler Controls.Item(i).Controls.Item(j).KeyPress, AddressOf frmAyuda_KeyPress
                     If Not IsNothing(Me.Controls(i).Controls(j).Controls) Then
                         For k = 0 To Me.Controls(i).Controls(j).Controls.Count - 1
                             AddHandler Controls.Item(i).Controls.Item(j).Controls.Item(k).KeyPress, AddressOf frmAyuda_KeyPress
@@ -270,12 +274,14 @@ Public Class frmAyuda
     Private Sub lbEsp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbEsp.Click
         Dim Lenguaje As String
         Dim Culture As String
+        Dim CultureUI As String
 
         Lenguaje = "es-CO" 'France(fr-FR) Suecia-Sverige (1053)  'China(zh-CN)  'Alemania(de-DE)  'Japon(ja-JP)
         ' The current culture is kept so the new language is applied only while MsgIdioma is
         ' shown, then restored; the running interface stays as it was and only the saved setting
         ' changes.
         Culture = System.Globalization.CultureInfo.CurrentCulture.IetfLanguageTag
+        CultureUI = System.Globalization.CultureInfo.CurrentUICulture.IetfLanguageTag
         SaveSetting("CAPRASIG", "CAPRAVul", "LENGUAJE", Lenguaje)
         My.Application.ChangeCulture(Lenguaje)
         My.Application.ChangeUICulture(Lenguaje)
@@ -286,7 +292,7 @@ Public Class frmAyuda
         Application.DoEvents()
 
         My.Application.ChangeCulture(Culture)
-        My.Application.ChangeUICulture(Culture)
+        My.Application.ChangeUICulture(CultureUI)
 
         Application.DoEvents()
 
@@ -296,10 +302,12 @@ Public Class frmAyuda
     Private Sub lbIng_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbIng.Click
         Dim Lenguaje As String
         Dim Culture As String
+        Dim CultureUI As String
 
         ' Same sequence as lbEsp_Click; keep both handlers in step.
         Lenguaje = "en-US" 'France(fr-FR) Suecia-Sverige (1053)  'China(zh-CN)  'Alemania(de-DE)  'Japon(ja-JP)
         Culture = System.Globalization.CultureInfo.CurrentCulture.IetfLanguageTag
+        CultureUI = System.Globalization.CultureInfo.CurrentUICulture.IetfLanguageTag
         SaveSetting("CAPRASIG", "CAPRAVul", "LENGUAJE", Lenguaje)
         My.Application.ChangeCulture(Lenguaje)
         My.Application.ChangeUICulture(Lenguaje)
@@ -310,7 +318,7 @@ Public Class frmAyuda
         Application.DoEvents()
 
         My.Application.ChangeCulture(Culture)
-        My.Application.ChangeUICulture(Culture)
+        My.Application.ChangeUICulture(CultureUI)
 
         Application.DoEvents()
 
