@@ -26,9 +26,11 @@ Public Class frmNuevo
         gbFunNew.Hide()
     End Sub
     Private Sub frmNuevo_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' Closing is cancelled so the same instance, with its handlers and combo items, can be
-        ' shown again.
-        e.Cancel = True
+        ' Closing is cancelled, unless Windows shuts down or the application exits, so the same
+        ' instance, with its handlers and combo items, can be shown again.
+        If e.CloseReason <> System.Windows.Forms.CloseReason.WindowsShutDown AndAlso e.CloseReason <> System.Windows.Forms.CloseReason.ApplicationExitCall Then
+            e.Cancel = True
+        End If
         CerrarVentana()
     End Sub
     Private Sub frmAbrir_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
@@ -146,10 +148,14 @@ Public Class frmNuevo
         Try
             ' Writing an empty .fvu file in the temp folder makes a name that cannot be used as a
             ' file name throw, which rejects it.
-            Ruta = My.Computer.FileSystem.GetParentPath(My.Computer.FileSystem.GetTempFileName) & "\" & NombreRAIZ(NombreFILE(tbNombre.Text)) & ".fvu"
+            Dim Temporal As String = My.Computer.FileSystem.GetTempFileName
+            Ruta = My.Computer.FileSystem.GetParentPath(Temporal) & "\" & NombreRAIZ(NombreFILE(tbNombre.Text)) & ".fvu"
+            My.Computer.FileSystem.DeleteFile(Temporal)
+            Dim Existia As Boolean = My.Computer.FileSystem.FileExists(Ruta)
             i = FreeFile()
             FileOpen(i, Ruta, OpenMode.Output)
             FileClose(i)
+            If Not Existia Then My.Computer.FileSystem.DeleteFile(Ruta)
         Catch ex As Exception
             lbMensaje.Text = My.Resources.MultIdioma.String141
             FileClose(i)
