@@ -197,10 +197,12 @@ Partial Public Class frmPrincipal
             End If
         Next
 
+        Dim ImgAnt As Image = pbCurva.Image
         pbCurva.Image = New Bitmap(pbCurva.Width, pbCurva.Height, Imaging.PixelFormat.Format24bppRgb)
+        If Not IsNothing(ImgAnt) Then ImgAnt.Dispose()
         G = Graphics.FromImage(pbCurva.Image)
         G.Clear(pbCurva.BackColor)
-        G = Nothing
+        G.Dispose()
 
         VolverAEditar = False
 
@@ -398,6 +400,7 @@ Partial Public Class frmPrincipal
 
         Gw = Graphics.FromImage(pbCurva.Image)
         Gw.Clear(pbCurva.BackColor)
+        Dim Relleno As SolidBrush = New SolidBrush(Color.FromArgb(100, Color.Yellow))
         ' PosCur(1) is the curve sliding in and PosCur(0) is the one sliding out. Going forward,
         ' the outgoing curve is the previous index, wrapped the same way as IndCurva.
         PosCur(1) = IndCurva
@@ -426,31 +429,31 @@ Partial Public Class frmPrincipal
                 XPos = XPos + Incr
                 If sender Is btSigCurva Then
                     DesRec.X = XPos
-                    Gw.DrawImage(FunVuls(PosCur(0)).VistaPrevia(Di).Clone, DesRec)
+                    Gw.DrawImage(FunVuls(PosCur(0)).VistaPrevia(Di), DesRec)
                     Gw.DrawRectangle(Pincel, DesRec)
                     If CurvaEdit = PosCur(0) Then
                         ' Translucent yellow marks the curve currently being edited.
-                        Gw.FillRectangle(New SolidBrush(Color.FromArgb(100, Color.Yellow)), DesRec)
+                        Gw.FillRectangle(Relleno, DesRec)
                     End If
                     ' The incoming image trails the outgoing one by a full width plus a 10 px gap.
                     DesRec.X = XPos - pbCurva.Width - 10
-                    Gw.DrawImage(FunVuls(PosCur(1)).VistaPrevia(Di).Clone, DesRec)
+                    Gw.DrawImage(FunVuls(PosCur(1)).VistaPrevia(Di), DesRec)
                     Gw.DrawRectangle(Pincel, DesRec)
                     If CurvaEdit = PosCur(1) Then
-                        Gw.FillRectangle(New SolidBrush(Color.FromArgb(100, Color.Yellow)), DesRec)
+                        Gw.FillRectangle(Relleno, DesRec)
                     End If
                 ElseIf sender Is btAntCurva Then
                     DesRec.X = -XPos - 10
-                    Gw.DrawImage(FunVuls(PosCur(0)).VistaPrevia(Di).Clone, DesRec)
+                    Gw.DrawImage(FunVuls(PosCur(0)).VistaPrevia(Di), DesRec)
                     Gw.DrawRectangle(Pincel, DesRec)
                     If CurvaEdit = PosCur(0) Then
-                        Gw.FillRectangle(New SolidBrush(Color.FromArgb(100, Color.Yellow)), DesRec)
+                        Gw.FillRectangle(Relleno, DesRec)
                     End If
                     DesRec.X = pbCurva.Width - XPos
-                    Gw.DrawImage(FunVuls(PosCur(1)).VistaPrevia(Di).Clone, DesRec)
+                    Gw.DrawImage(FunVuls(PosCur(1)).VistaPrevia(Di), DesRec)
                     Gw.DrawRectangle(Pincel, DesRec)
                     If CurvaEdit = PosCur(1) Then
-                        Gw.FillRectangle(New SolidBrush(Color.FromArgb(100, Color.Yellow)), DesRec)
+                        Gw.FillRectangle(Relleno, DesRec)
                     End If
                 End If
                 pbCurva.Refresh()
@@ -458,12 +461,13 @@ Partial Public Class frmPrincipal
             Next
         End If
         DesRec.X = 0
-        Gw.DrawImage(FunVuls(IndCurva).VistaPrevia(Di).Clone, DesRec)
+        Gw.DrawImage(FunVuls(IndCurva).VistaPrevia(Di), DesRec)
         If CurvaEdit = IndCurva Then
-            Gw.FillRectangle(New SolidBrush(Color.FromArgb(100, Color.Yellow)), DesRec)
+            Gw.FillRectangle(Relleno, DesRec)
         End If
         pbCurva.Refresh()
-        Gw = Nothing
+        Relleno.Dispose()
+        Gw.Dispose()
         Pincel = Nothing
 
         ' The metadata grid always edits the curve that is currently shown.
