@@ -343,7 +343,7 @@ Partial Public Class frmPrincipal
                         Dim TmpVul2 As WELTEZO.Capra.VulnerabilityItem = ReadFromDatabase(CInt(ttmp.Rows(tmpind)("ID_fvu").ToString()), TipoConex)
 
                         For i = 0 To TmpPg.Parameters.Count - 1
-                            If i <= TmpVul2.MetaData.HumanParameters.Parameters.Count - 1 Then
+                            If i <= If(rbVulnerFis.Checked, TmpVul2.MetaData.PhysicalParameters, TmpVul2.MetaData.HumanParameters).Parameters.Count - 1 Then
                                 If rbVulnerFis.Checked = True Then
                                     vtmp = TmpVul2.MetaData.PhysicalParameters.Parameters(i).Value
                                 Else
