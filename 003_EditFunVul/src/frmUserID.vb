@@ -23,7 +23,9 @@ Public Class frmUserID
 
     Private Sub frmUserID_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Cancelling keeps the instance alive so it can be shown again.
-        e.Cancel = True
+        If e.CloseReason <> System.Windows.Forms.CloseReason.WindowsShutDown AndAlso e.CloseReason <> System.Windows.Forms.CloseReason.ApplicationExitCall Then
+            e.Cancel = True
+        End If
 
         Me.Hide()
     End Sub
