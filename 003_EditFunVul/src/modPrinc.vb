@@ -230,6 +230,7 @@ Module modPrinc
         Tamaño = Graf.MeasureString(Texto, Fuente)
         Brocha.Color = Color.Black
         Graf.DrawString(Texto, Fuente, Brocha, (Destino.Width - Tamaño.Width) / 2, 1)
+        Fuente.Dispose()
 
         Graf.Dispose()
         Lapiz.Dispose()
@@ -257,7 +258,7 @@ Module modPrinc
         Dim k As Integer
         Dim Dif As Single = 1.0E+30
         Bases = New Integer(2) {}
-        Bases(0) = 2
+        Bases(0) = 1
         Bases(1) = 2
         Bases(2) = 5
         Dim Potencia As Long
@@ -335,7 +336,9 @@ Module modPrinc
                 If Datos(0, k) > Rect.Width Then Rect.Width = Datos(0, k)
             Next
         End If
-        GraficaXY(Imagen, New Font("Arial", 7), My.Resources.MultIdioma.String146, My.Resources.MultIdioma.String147, NomDirCorto(NombreFILE(Curva.FileName), 25), Datos, Rect)
+        Using FuenteEtiq As New Font("Arial", 7)
+            GraficaXY(Imagen, FuenteEtiq, My.Resources.MultIdioma.String146, My.Resources.MultIdioma.String147, NomDirCorto(NombreFILE(Curva.FileName), 25), Datos, Rect)
+        End Using
         Return Imagen
     End Function
 
@@ -477,7 +480,8 @@ Module modPrinc
     End Function
 
     Public Function AjustaAnchoComboList(ByRef Objecto As ComboBox) As Integer
-        Dim Graf As Graphics = Graphics.FromImage(New Bitmap(100, 10, PixelFormat.Format24bppRgb))
+        Dim Bmp As New Bitmap(100, 10, PixelFormat.Format24bppRgb)
+        Dim Graf As Graphics = Graphics.FromImage(Bmp)
         Dim k As Integer
         Dim Tam As SizeF
         Dim Ancho As Integer = -1
@@ -490,6 +494,7 @@ Module modPrinc
         ' items need more room.
         If Ancho > Objecto.Width Then Ancho = Ancho + 10
         Graf.Dispose()
+        Bmp.Dispose()
         Graf = Nothing
         Return Ancho
     End Function
