@@ -22,7 +22,7 @@ Public Class CHerramientas
     ' Retorno:			= TRUE; NombreTabla correcto
     '                   = FALSE; NombreTabla incorrecto
     Public Shared Function NombreTablaCorrecto(ByVal PsNomTabla As String) As Boolean
-        ' Despite its name, this array lists rejected characters. Any character not in it passes,
+        ' Despite its name, this array lists rejected characters. Only letters, digits, dot and underscore pass,
         ' and an empty name returns True.
         Dim chaAceptados() As Char   ' Caracteres Aceptados en el nombre de la tabla
         Dim iPos As Integer
@@ -42,6 +42,12 @@ Public Class CHerramientas
 
                 ' Stops at the first rejected character found.
                 If iPos >= 0 Then
+                    Return False
+                End If
+            Next
+
+            For i = 0 To PsNomTabla.Length - 1
+                If Not (Char.IsLetterOrDigit(PsNomTabla(i)) OrElse PsNomTabla(i) = "."c OrElse PsNomTabla(i) = "_"c) Then
                     Return False
                 End If
             Next
