@@ -10,8 +10,8 @@ Public Class xmlRW
 
     ''' <summary>
     ''' parent holds the GetHashCode of the parent dato, or 0 at top level, and hasChilds marks a
-    ''' branch. alreadyWrite, once set by WriteXMLBranch or getTxt, is never reset, so a later
-    ''' writeXML or getTxt omits that leaf.
+    ''' branch. alreadyWrite is set by WriteXMLBranch or getTxt; writeXML clears it before writing,
+    ''' but a later getTxt omits that leaf.
     ''' </summary>
     Public Class dato
         Public key As String
@@ -58,13 +58,16 @@ Public Class xmlRW
             If System.IO.File.Exists(archivo) Then
                 ''lo abrimos como lector de xmls
                 Dim reader As New XmlTextReader(archivo)
+                Try
                 ''No resolvemos entidades externas
                 reader.XmlResolver = Nothing
 
                 ''Empezamos la lectura
                 readBranch(reader, 0, "")
+                Finally
                 ''Cerramos el documento
                 reader.Close()
+                End Try
             Else
                 ''Regresamos el error.
                 Return "El archivo no existe"
@@ -82,21 +85,37 @@ Public Class xmlRW
             ByVal reader As XmlTextReader, ByVal parent As Integer, ByVal parentName As String)
         ''Tenemos un nuevo miembro de la rama
         Dim isEmpty As Boolean
-        ' reading is True between a start tag and its first text or whitespace node.
+        ' reading is True between a start tag and its first text, whitespace or child element.
         Dim reading As Boolean
         Dim chDesc As String = ""
+        If reader.NodeType = XmlNodeType.Element Then
+            reading = True
+            isEmpty = reader.IsEmptyElement
+            chDesc = reader.Name
+        End If
 
         ''Leemos el arbol
         While reader.Read
 
             ''Vemos donde andamos
             If reader.NodeType = XmlNodeType.Element Then
+                If reading And Not isEmpty Then
+                    ' An element that follows a start tag directly is that tag's first child.
+                    Dim padre As New dato
+                    padre.hasChilds = True
+                    padre.valor = ""
+                    padre.key = chDesc
+                    padre.parent = parent
+                    map.Add(map.Count + 1, padre)
+                    readBranch(reader, padre.GetHashCode, padre.key)
+                    reading = False
+                    Continue While
+                End If
                 ''en la primer rama, dependiendo de lo que tengamos puede ser un dato o
                 ''otra rama 
                 reading = True
-                ' A branch is only recognized when whitespace follows its start tag, so input must
-                ' be indented like the output of writeXML. XmlTextReader reports whitespace nodes
-                ' by default.
+                ' A branch is recognized when whitespace or a child element follows its start
+                ' tag. XmlTextReader reports whitespace nodes by default.
                 isEmpty = reader.IsEmptyElement
                 chDesc = reader.Name
             ElseIf reader.NodeType = XmlNodeType.Text Or reader.NodeType = XmlNodeType.CDATA Then
@@ -139,6 +158,8 @@ Public Class xmlRW
                 ''terminamos de leer 
                 reading = False
             ElseIf reader.NodeType = XmlNodeType.EndElement Then
+                ' An element closed with no content is kept like an empty element.
+                If reading Then isEmpty = True
                 ''Verificamos que cerrar que no cerremos una rama anterior
                 If reader.Name.Equals(parentName) Then
                     ''Si cerramos la rama ya nos salimos del ciclo
@@ -180,8 +201,14 @@ Public Class xmlRW
             Dim codificacion As System.Text.Encoding = System.Text.Encoding.UTF8
 
             cont = 0
+            ' Leaves marked by an earlier writeXML or getTxt are written again.
+            For Each entrada As DictionaryEntry In map
+                Dim marcado As dato = DirectCast(entrada.Value, dato)
+                marcado.alreadyWrite = False
+            Next
             ''Lo abrimos como escritor de xmls
             Dim writer As New XmlTextWriter(archivo, codificacion)
+            Try
 
             '' Indicamos que nuestro xml será editado por el ser humano usado sangria
             writer.Formatting = Formatting.Indented
@@ -190,7 +217,7 @@ Public Class xmlRW
             ''Escribimos las llaves en el arbol
             While cont < map.Count
                 ' The loop ends only when the written count reaches map.Count. Every entry must
-                ' therefore chain up to parent 0, and no leaf may already be marked written;
+                ' therefore chain up to parent 0;
                 ' otherwise each pass adds 0 and the loop never exits. XmlTextWriter accepts one
                 ' root element only, so the map should hold a single top-level branch.
                 cont = cont + WriteXMLBranch(writer, 0)
@@ -200,8 +227,10 @@ Public Class xmlRW
             writer.WriteEndDocument()
             writer.Flush()
 
+            Finally
             ''Cerramos el archivo
             writer.Close()
+            End Try
 
         Catch e As Exception
             Throw e
@@ -257,7 +286,7 @@ Public Class xmlRW
     ''' named after its key, so keys must be valid identifiers, and parentName is inserted as
     ''' written; top level expects a text such as "0". For example, branch Db under Root gives Dim
     ''' Db as Integer = xml.addKE("Db","",Root,True). Leaves are marked written here too, so a later
-    ''' writeXML skips them.
+    ''' getTxt skips them.
     ''' </summary>
     Public Function getTxt(ByVal hash As Integer, ByVal parentName As String) As String
         Dim salida As String = ""
