@@ -701,6 +701,12 @@ Public Module PMLFunctions
         End If
 
 
+        ' An upper end with a rate of 0 is given the same tiny rate as in NuaBetaUnaAmenaza,
+        ' which keeps its log finite.
+        If Ap3Yobj = 0.0# Then
+            Ap3Yobj = 0.00000000000000000001
+        End If
+
         'Lo tomaré de 'punto inicial'
         Dim T_oldx As Double 
         T_oldx = Lim
