@@ -400,8 +400,8 @@ Public Class PerdidaIndividual
         ' Relative means within Epsilon of 0 or 1 skip the beta fit, which needs a mean strictly
         ' inside (0, 1).
         EApP = EsperanzaRelativa
-        If EApP < Epsilon Then Return New PerdidaIndividual(0, 0, mvarExpuesto * Ret, 1, 0)
-        If EApP > 1 - Epsilon Then Return Total(mvarExpuesto * Ret)
+        If EApP < Epsilon Then Return New PerdidaIndividual(0, 0, ValorExpuesto * (R2 - R1) * Ret, 1, 0)
+        If EApP > 1 - Epsilon Then Return New PerdidaIndividual(ValorExpuesto * (R2 - R1) * Ret, 0, ValorExpuesto * (R2 - R1) * Ret, 0, 1)
 
         'Si la prob de 1 <1, entonces hay que ajustar
         lEApP = ValorExpuesto * (R2 - R1) * Ret ' las prob si son 1 son constantes
