@@ -286,13 +286,13 @@ Public Class ResultadosEscenario
                     Exit For
                 End If
             Next ind
-            If Not integro And veces <= nVeces Then
+            If Not integro And veces < nVeces Then
             Else
                 Exit Do
             End If
         Loop
         ' a1 holds the index of the last point checked.
-        If veces >= nVeces Then
+        If Not integro Then
             Return "Se excedió el número de iteraciones en AjustaIntegrabilidad, con I=" & a1
         End If
         Return ""
