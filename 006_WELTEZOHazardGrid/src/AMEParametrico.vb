@@ -246,7 +246,12 @@ Public Class AMEParametrico
         mvarFs = New FileStream(Archivo, FileMode.Open, FileAccess.Read)
         br = New BinaryReader(mvarFs)
 
-        ReadHead(br)
+        Try
+            ReadHead(br)
+        Catch
+            mvarFs.Close()
+            Throw
+        End Try
 
         ' We redefine the type of the fundamental attenuation model
         ' to the first one
