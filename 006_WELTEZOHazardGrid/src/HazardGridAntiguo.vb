@@ -325,6 +325,7 @@ Faltan_Grids:
                     ScenarioGrids(i, j) = New ModGRN(newHG.ScenarioGrids(i, j).Tipo, newHG.ScenarioGrids(i, j).MyGridHeader)
                 Next j
             Next i
+            mvarCurrentScenario = 0
         End If
     End Sub
 
@@ -570,7 +571,7 @@ Faltan_Grids:
         MetaDatos.EastBound = Math.Max(newBounds.Xmax, newBounds.Xmin)
         MetaDatos.SouthBound = Math.Min(newBounds.Ymax, newBounds.Ymin)
         MetaDatos.NorthBound = Math.Max(newBounds.Ymax, newBounds.Ymin)
-        mvarFs.Position = 0
+        mvarFs.Position = mvarFs.Length
         Dim fsw = New IO.BinaryWriter(mvarFs)
         MetaDatos.escribirBinario(fsw)
         ' Closing this writer also closes mvarFs, so this must be the last write on the file.
@@ -863,6 +864,7 @@ Faltan_Grids:
 
         mf = New HazardGridAntiguo
         mf.OpenRead(ArchivoFinal)
+        Try
         ReDim Grids(NumPeriodos)
 
         For i = 1 To NumPeriodos
@@ -887,6 +889,9 @@ Faltan_Grids:
             End If
         Next
         Return Grids
+        Finally
+            mf.Close()
+        End Try
 
     End Function
 
@@ -1044,8 +1049,8 @@ Faltan_Grids:
         Dim N As Integer
         Dim M As Integer
 
-        N = UBound(Parametros, 1)
-        M = UBound(Parametros, 2)
+        N = UBound(newParametros, 1)
+        M = UBound(newParametros, 2)
         ReDim Parametros(N, M)
 
         For i = 1 To N
