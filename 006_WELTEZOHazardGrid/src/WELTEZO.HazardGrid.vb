@@ -61,7 +61,9 @@ Public Class SismoParametrico
     End Sub
 
     ''' <summary>
-    ''' Polygons and Imo stay unset here, so NumPolate is 0 until Lee fills them.
+    ''' Polygons stay unset here, so NumPolate is 0 until Lee fills them. Imo holds only the
+    ''' default slot, set to model 1, the first of the array GetIntensidad takes; newAttMod itself
+    ''' is not kept.
     ''' </summary>
     Public Sub New(ByVal grdHeader As GridHeader, ByVal foco As Clases.ParamJB, ByVal newOrigen As PointType, ByVal newAttMod As Attenuation.ModeloAtenuacion, ByVal newMag As Double, ByVal newTipo As TipoSource, ByVal newK1 As Double, ByVal newK2 As Double)
         mvarCabeza = grdHeader.SuperClon()
@@ -73,6 +75,8 @@ Public Class SismoParametrico
         mvarTipoFuente = newTipo
         mvarK1 = newK1
         mvarK2 = newK2
+        ReDim mvarImo(0)
+        mvarImo(0) = 1
     End Sub
 
     Public Sub Close()
