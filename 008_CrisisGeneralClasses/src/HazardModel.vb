@@ -278,12 +278,13 @@ Public Class HazardModel
         For ALF = 1 To Me.Nreg
             If Me.Reg(ALF).Model = TipoProceso.Poisson Then
                 ' In the Poisson branch M0 holds the rate Lambda0 and E holds the minimum
-                ' magnitude. DENS is Lambda0 times beta.
+                ' magnitude. DENS is Lambda0 times beta, divided by the truncation term of
+                ' DatPoiss.Lambda, so DENS * Exp(-BETA * M) is the rate density at M.
                 M0 = Me.Reg(ALF).DatPoiss.Lambda0
                 E = Me.Reg(ALF).DatPoiss.M0
                 MU = Me.Reg(ALF).DatPoiss.Emu
                 BETA = Me.Reg(ALF).DatPoiss.EBeta
-                DENS = M0 * BETA
+                DENS = M0 * BETA / (System.Math.Exp(-BETA * E) - System.Math.Exp(-BETA * MU))
             Else
                 ' In the characteristic branch M0 holds the rate 1/EMt. DENS scales a normal
                 ' density truncated between E and MU, using 6.283185308 = 2*pi.
