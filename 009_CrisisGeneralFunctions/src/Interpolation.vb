@@ -186,7 +186,7 @@ Public Module Interpolation
                         XD = XDada
                     End If
                     If BanLogY Then
-                        If ((Y(I - 1) = 0) Or (Y(I) = 0.0R)) Then
+                        If ((Y(I - 1) <= 0) Or (Y(I) <= 0.0R)) Then
                             Resultado = 1
                             InterpolaSacaY = 0.0R
                             Exit Function
