@@ -8,7 +8,11 @@ Public Module Text
         D = System.IO.Path.GetDirectoryName(A)
         ' Only the last extension is removed, so a.tar.gz keeps a.tar.
         F = System.IO.Path.GetFileNameWithoutExtension(A)
-        QuitaExtension = D & "\" & F
+        If D = "" Then
+            QuitaExtension = F
+        Else
+            QuitaExtension = D & "\" & F
+        End If
 
         Exit Function
 
