@@ -41,7 +41,7 @@ Imports System.Windows.Forms
             Pena = New Pen(ColorFrontera)
             ReDim P1(0 To N - 1)
             Pena.Width = Ancho
-            Gr = Graphics.FromImage(BM)
+            If Gr Is Nothing Then Gr = Graphics.FromImage(BM)
             For i = 1 To N
                 ' Input arrays are 1-based while the Point array is 0-based.
                 P1(i - 1) = LogToPix(x(i), y(i))
@@ -53,21 +53,24 @@ Imports System.Windows.Forms
                 If Hatch Then
                     BrushHatch = New HatchBrush(HatchStyle.DottedGrid, ColorRelleno, Fondo)
                     Gr.FillPolygon(BrushHatch, P1, FillMode.Winding)
+                    BrushHatch.Dispose()
                 Else
                     BrushSolid = New SolidBrush(Fondo)
                     Gr.FillPolygon(BrushSolid, P1, FillMode.Winding)
+                    BrushSolid.Dispose()
                 End If
             End If
             Gr.DrawPolygon(Pena, P1)
+            Pena.Dispose()
         End Sub
         Public Sub PolyLineaMOS(ByRef P As PictureBox, ByVal X As Double(), ByVal Y As Double(), ByVal N As Integer, ByVal ColorFrontera As Color, ByVal Ancho As Short)
             Dim i As Integer
             Dim P1, P2 As Point
             Dim Pena As New Pen(ColorFrontera)
-            If N < 2 Then Exit Sub
+            If N < 2 Then Pena.Dispose() : Exit Sub
 
             Pena.Width = Ancho
-            Gr = Graphics.FromImage(BM)
+            If Gr Is Nothing Then Gr = Graphics.FromImage(BM)
             P1 = LogToPix(X(1), Y(1))
             For i = 2 To N
                 P2 = LogToPix(X(i), Y(i))
@@ -75,10 +78,13 @@ Imports System.Windows.Forms
                 P1.X = P2.X
                 P1.Y = P2.Y
             Next i
+            Pena.Dispose()
 
         End Sub
         Public Sub ScaleMOS(ByRef P As PictureBox, ByRef x1 As Double, ByRef y1 As Double, ByRef x2 As Double, ByRef y2 As Double, Optional ByVal Width As Integer = 100, Optional ByVal Height As Integer = 100)
             Dim Gra As Graphics
+            If Gr IsNot Nothing Then Gr.Dispose()
+            If BM IsNot Nothing Then BM.Dispose()
             EscLogica = RectangleF.FromLTRB(x1, y1, x2, y2)
             Brush = Brushes.Black
             ' Without a picture box the bitmap takes the Width and Height arguments, which default
@@ -107,17 +113,18 @@ Imports System.Windows.Forms
             Dim Pena As New Pen(CC)
             Pena.Width = Ancho
             Pena.DashStyle = Estilo
-            Gr = Graphics.FromImage(BM)
+            If Gr Is Nothing Then Gr = Graphics.FromImage(BM)
             W1.X = (x1 - EscLogica.Left) * EscPixels.Width / EscLogica.Width
             W1.Y = (y1 - EscLogica.Top) * EscPixels.Height / EscLogica.Height
             W2.X = (x2 - EscLogica.Left) * EscPixels.Width / EscLogica.Width
             W2.Y = (y2 - EscLogica.Top) * EscPixels.Height / EscLogica.Height
             Gr.DrawLine(Pena, W1, W2)
+            Pena.Dispose()
         End Sub
         Public Sub CirculoMOS(ByVal P As PictureBox, ByRef x1 As Double, ByRef y1 As Double, ByVal CC As Color, ByVal Ancho As Integer)
             Dim W1 As Point
             Dim Bru As New SolidBrush(CC)
-            Gr = Graphics.FromImage(BM)
+            If Gr Is Nothing Then Gr = Graphics.FromImage(BM)
             W1 = LogToPix(x1, y1)
             ' Ancho is the dot diameter in pixels, centred on the point.
             Gr.FillEllipse(Bru, CInt(W1.X - Ancho / 2), CInt(W1.Y - Ancho / 2), Ancho, Ancho)
@@ -267,11 +274,14 @@ Imports System.Windows.Forms
             GVer.ScaleMOS(Ver, MinX, MaxY, MaxX, MinY, 100, 100)
         End If
         'Define el gráfico que se va a crear a partir de la imagen de fondo
+        If GPic.Gr IsNot Nothing Then GPic.Gr.Dispose()
         GPic.Gr = Graphics.FromImage(GPic.BM)
         GPic.Gr.SmoothingMode = SmoothingMode.AntiAlias
         'Grafica el histograma horizontal
+        If GHor.Gr IsNot Nothing Then GHor.Gr.Dispose()
         GHor.Gr = Graphics.FromImage(GHor.BM)
         'Grafica el histograma vertical
+        If GVer.Gr IsNot Nothing Then GVer.Gr.Dispose()
         GVer.Gr = Graphics.FromImage(GVer.BM)
         ' When Escala is False the scales and bitmaps from the previous call are reused, and no
         ' grid or labels are drawn.
