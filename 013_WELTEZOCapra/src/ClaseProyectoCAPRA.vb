@@ -725,8 +725,9 @@ Partial Public Class ClaseProyectoCapra
                     Case ".BMP", ".JPG", ".JPEG"
                         Try
                             ' The bitmap is built only to confirm that the file loads.
-                            Dim B As New Bitmap(Rast(i))
-                            AddRaster(Rast(i))
+                            Using B As New Bitmap(Rast(i))
+                                AddRaster(Rast(i))
+                            End Using
                         Catch ex As Exception
                             AddErrorUU("Imposible leer archivo " & Rast(i), Result)
                         End Try
@@ -753,10 +754,10 @@ Partial Public Class ClaseProyectoCapra
                 Dim tempo1 As New Temporalidad
                 Dim Linea As String = LineTemporalidad(i - 1)
                 InputArray = Split(Linea, " ")
-                For Iscifile = 0 To UBound(InputArray)
+                For ti As Integer = 0 To UBound(InputArray)
                     ' Tokens are split on single spaces; the empty tokens from repeated spaces and
                     ' lone commas are ignored.
-                    If InputArray(Iscifile) <> "" And InputArray(Iscifile) <> "," Then tempo1.Add(InputArray(Iscifile))
+                    If InputArray(ti) <> "" And InputArray(ti) <> "," Then tempo1.Add(InputArray(ti))
                 Next
                 If Leyovul Then
                     AddAmenaza(Ame1, Vul1, tempo1)
@@ -775,7 +776,7 @@ Partial Public Class ClaseProyectoCapra
                         Case ".shp", ".dbf"
                             ' .shp and .dbf paths are kept without extension; ComputeRisk appends
                             ' "_Riesgo" to this base name.
-                            Expo(i) = System.IO.Path.GetDirectoryName(Expo(i)) & "\" & System.IO.Path.GetFileNameWithoutExtension(Expo(i))
+                            Expo(i) = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Expo(i)), System.IO.Path.GetFileNameWithoutExtension(Expo(i)))
                     End Select
                     Me.AddExpo(Expo(i))
                 Else
@@ -1694,7 +1695,7 @@ Partial Public Class ClaseProyectoCapra
         Next
         ' This is set before WriteRiskMetadata, which builds its metadata from this project.
         mvarTipoAnalisis = IIf(Escenario = 0, "Probabilista", "Escenario " & Escenario).ToString()
-        WriteRiskMetadata()
+        Resultado.AddRange(WriteRiskMetadata())
 
         RaiseEvent Mensaje("Cálculo terminado")
         PrintLine(IFileLog, "Cálculo terminado ", TAB(50), DateAndTime.Timer)
