@@ -40,9 +40,9 @@ Public Class MetadatosCPR
         ReDim FechaCreacion(0)
         FechaCreacion(0) = New CI_Date
         FechaCreacion(0).ddate = New gco_Date
-        ' The short date format follows the machine's current culture, so the text differs between
-        ' locales.
-        FechaCreacion(0).ddate.Date = Date.Now.ToShortDateString()
+        ' The date is written as year-month-day with the invariant culture, so the text is the same
+        ' in every locale.
+        FechaCreacion(0).ddate.Date = Date.Now.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
         FechaCreacion(0).dateType = {New gmd_Code}
         FechaCreacion(0).dateType(0).Value = "creation"
         FechaCreacion(0).dateType(0).codeListValue = "creation"
@@ -296,17 +296,17 @@ Public Class MetadatosCPR
 
                     ' The bounds are written as they come from the shape, with no reprojection.
                     ' They are taken as longitude and latitude because the record declares
-                    ' EPSG:4326. ToString follows the current culture, so the decimal separator
-                    ' may be a comma.
+                    ' EPSG:4326. ToString uses the invariant culture, so the decimal separator
+                    ' is always a point.
                     With .extent(0).geographicElement(0)
                         .eastBoundLongitude = New gco_Decimal
-                        .eastBoundLongitude.Decimal = shp.Bounds.Xmax.ToString
+                        .eastBoundLongitude.Decimal = shp.Bounds.Xmax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         .westBoundLongitude = New gco_Decimal
-                        .westBoundLongitude.Decimal = shp.Bounds.Xmin.ToString
+                        .westBoundLongitude.Decimal = shp.Bounds.Xmin.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         .northBoundLatitude = New gco_Decimal
-                        .northBoundLatitude.Decimal = shp.Bounds.Ymax.ToString
+                        .northBoundLatitude.Decimal = shp.Bounds.Ymax.ToString(System.Globalization.CultureInfo.InvariantCulture)
                         .southBoundLatitude = New gco_Decimal
-                        .southBoundLatitude.Decimal = shp.Bounds.Ymin.ToString
+                        .southBoundLatitude.Decimal = shp.Bounds.Ymin.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                     End With
 
@@ -323,7 +323,7 @@ Public Class MetadatosCPR
                     ContactoMetadatos = New MD_Contact
                     ContactoMetadatos.CI_ResponsibleParty = rsp
                     FechaMetadatos = New gco_Date
-                    FechaMetadatos.Date = Date.Now.ToShortDateString()
+                    FechaMetadatos.Date = Date.Now.ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture)
                     .Items(0) = ContactoMetadatos
                     .Items(1) = FechaMetadatos
                     .Items(2) = ReferenceSystem
@@ -331,11 +331,11 @@ Public Class MetadatosCPR
                 End With
 
 
+                ' This runs only when OpenRead succeeded, so a map that fails to open gets no
+                ' file. The name swaps the extension, so
+                ' "C:\p\mapa.shp" gives "C:\p\mapa.xml".
+                writeXML(Path.ChangeExtension(shp.FileName, "xml"))
             End If
-            ' This runs whether or not OpenRead succeeded, so a map that fails to open still gets
-            ' a file, written from the new, unfilled record. The name swaps the extension, so
-            ' "C:\p\mapa.shp" gives "C:\p\mapa.xml".
-            writeXML(Path.ChangeExtension(shp.FileName, "xml"))
         Next
     End Sub
 
