@@ -91,6 +91,7 @@ Public Class ResultadosCapra
         Dim sLinea As String
         Dim file As Integer = FreeFile()
         FileOpen(file, Archivo, OpenMode.Output, OpenAccess.Write)
+        Try
         PrintLine(file, "No. de temporalidades:             " & NumTemporalidades)
         PrintLine(file, "No. de puntos:               " & NumPuntosDeCurva)
         PrintLine(file, "                             ")
@@ -166,9 +167,9 @@ Public Class ResultadosCapra
         PrintLine(file, "  ")
         PrintLine(file, "Escenarios críticos")
         PrintLine(file, " N   Tmp   Esc     Frec      E(P)    Nombre")
-        ' At most five worst scenarios are listed. The limit comes from PeoresFisica even for
-        ' Humana, so PeoresHumana needs at least that many entries or Item throws.
-        Dim LastElement As Integer = Math.Min(5, PeoresFisica.Count)
+        ' At most five worst scenarios are listed. The limit comes from the list of the class
+        ' being written, PeoresHumana for Humana and PeoresFisica otherwise.
+        Dim LastElement As Integer = Math.Min(5, If(clase = LossFunctions.ClaseDePerdida.Humana, PeoresHumana.Count, PeoresFisica.Count))
         For i = 1 To LastElement
             ' For a class other than Fisica or Humana, this empty result is the one that gets
             ' printed.
@@ -184,7 +185,9 @@ Public Class ResultadosCapra
                           Format(resultados.Escenario, "00000") & "  " & Format(resultados.Frecuencia, "scientific") & "  " & _
                           Format(resultados.Perdida.PorClase(clase).Esperanza, "scientific") & "  " & resultados.Nombre)
         Next
+        Finally
         FileClose(file)
+        End Try
     End Sub
 
 #End Region
