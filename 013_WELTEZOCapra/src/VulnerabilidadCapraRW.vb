@@ -21,7 +21,7 @@ Public Class VulnerabilidadCapraRW
             Dim file As String = strItem.FileName
             If Not System.IO.Path.IsPathRooted(file) Then
                 ' Relative names are resolved against the folder of archivoRW.
-                file = System.IO.Path.GetDirectoryName(archivoRW) & "\" & file
+                file = System.IO.Path.Combine(If(System.IO.Path.GetDirectoryName(archivoRW), String.Empty), file)
             End If
             Dim vulnerabilidades As Capra.VulnerabilityItem = Capra.VulnerabilityItem.LeeFVU(file)
             If vulnerabilidades Is Nothing Then
