@@ -19,12 +19,15 @@ Public Class xmlRW
             If File.Exists(archivo) Then
 
                 Dim leer As New XmlTextReader(archivo)
+                Try
                 ' With no resolver, the reader does not fetch external DTDs or entities that the
                 ' file references.
                 leer.XmlResolver = Nothing
                 readBranch(leer, 0, "")
 
-                leer.Close()
+                Finally
+                    leer.Close()
+                End Try
 
             Else
                 Return "El archivo no existe"
@@ -41,9 +44,25 @@ Public Class xmlRW
         Dim vacio As Boolean
         Dim DatoK As dato
         Dim DatoP As dato
+        If reader.NodeType = XmlNodeType.Element Then
+            letra = True
+            vacio = reader.IsEmptyElement
+            name = reader.Name
+        End If
         While Reader.Read()
 
             If Reader.NodeType = XmlNodeType.Element Then
+                If letra = True And vacio = False Then
+                    ' An element that follows a start tag directly is that tag's first child.
+                    DatoP = New dato
+                    DatoP.hasChilds = True
+                    DatoP.key = name
+                    DatoP.parent = parent
+                    map.Add(map.Count + 1, DatoP)
+                    readBranch(reader, DatoP.GetHashCode, DatoP.key)
+                    letra = False
+                    Continue While
+                End If
                 letra = True
                 vacio = Reader.IsEmptyElement
                 name = Reader.Name
@@ -74,6 +93,8 @@ Public Class xmlRW
                 letra = False
 
             ElseIf Reader.NodeType = XmlNodeType.EndElement Then
+                ' An element closed with no content is kept like an empty element.
+                If letra Then vacio = True
                 ' Only the closing tag of this branch's own element ends the recursion. Other end
                 ' tags are passed over.
                 If Reader.Name.Equals(parentName) Then
@@ -94,6 +115,10 @@ Public Class xmlRW
             Dim Codificador = System.Text.Encoding.UTF8
             Dim i As Integer = 0
             Dim escritor As New XmlTextWriter(archivo, Codificador)
+            Try
+            For Each DE As DictionaryEntry In map
+                CType(DE.Value, dato).alreadyWrite = False
+            Next
             escritor.Formatting = Formatting.Indented
             escritor.WriteStartDocument()
 
@@ -107,7 +132,9 @@ Public Class xmlRW
             escritor.WriteEndDocument()
 
             escritor.Flush()
-            escritor.Close()
+            Finally
+                escritor.Close()
+            End Try
         Catch ex As Exception
             Throw ex
         End Try
@@ -130,8 +157,8 @@ Public Class xmlRW
                         totalwriter += WriteXMLBranch(writer, .GetHashCode)
                         writer.WriteEndElement()
                     Else
-                        ' alreadyWrite is never reset, so a later writeXML or getTxt on the same
-                        ' map skips these leaves.
+                        ' alreadyWrite is cleared at the start of writeXML; a getTxt after it on
+                        ' the same map skips these leaves.
                         If .alreadyWrite = False Then
                             .alreadyWrite = True
                             WriteCHildXML(writer, .key, .valor)
