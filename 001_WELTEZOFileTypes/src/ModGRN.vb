@@ -1157,13 +1157,12 @@ Public Class ModGRN
         'Writes Surfer 6.x ASCII file
         Dim fsw As New StreamWriter(fs)
         mvarHeader.WriteASCII(fsw)
-        ' One text line per row, with values separated by two spaces and formatted in the
-        ' current culture. readGRNASCIIFile parses with Double.Parse in the current culture,
-        ' so a file reads back only under matching culture settings.
+        ' One text line per row, with values separated by two spaces and written with a
+        ' decimal point whatever the culture, as readGRNASCIIFile parses them.
         For j As Int16 = 1 To Me.Ny
             'Por nodo en Y, pone las alturas desde menor X hasta mayor X
             For i As Integer = 1 To Me.Nx
-                fsw.Write((CDbl(GetZ(i, j))).ToString & "  ")
+                fsw.Write((CDbl(GetZ(i, j))).ToString(System.Globalization.CultureInfo.InvariantCulture) & "  ")
             Next i
             RaiseEvent Avance("Writing file", j / Me.Ny * 100)
             fsw.WriteLine()
@@ -1335,7 +1334,7 @@ Public Class ModGRN
             currentLine = fsr.ReadLine
             records = currentLine.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             For ii As Integer = 0 To UBound(records)
-                value = Double.Parse(records(ii))
+                value = Double.Parse(records(ii), System.Globalization.CultureInfo.InvariantCulture)
                 SetZValue(CI, CJ, value)
                 CI += 1
                 If CI > Nx Then
