@@ -70,6 +70,24 @@ Public Class ShapeTests
     End Sub
 
     <Fact>
+    Public Sub AccentedNamesAndTextsReadBack()
+        Dim baseName As String = Path.Combine(Path.GetTempPath(), "geo_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(baseName)
+        baseName = Path.Combine(baseName, "capa")
+        Dim sh As New Shape()
+        sh.OpenCreate(baseName, TiposShape.Punto, New ArrayList From {New DBFFieldDescriptor("AÑO", "C"c, 10, 0), New DBFFieldDescriptor("VAL", "N"c, 10, 2)})
+        Dim rec As New ShapeRecord(TiposShape.Punto)
+        rec.AddPoint(New PointType(1, 1, 0))
+        sh.AddRecord(sh.CreateDBFRecord(32, New Object() {Nothing, "Peña", 7.25}, 2), rec)
+        sh.Close()
+        sh = New Shape()
+        Assert.True(sh.OpenRead(baseName))
+        Assert.Equal("Peña", Trim(CStr(sh.GetCurrentValueOfField("AÑO"))))
+        Assert.Equal(7.25, CDbl(sh.GetCurrentValueOfField("VAL")))
+        sh.Close()
+    End Sub
+
+    <Fact>
     Public Sub SubdividePolygonAndPolylineIntoWeightedPoints()
         Dim pol As New ShapeRecord(TiposShape.Polygon)
         For Each c As Double() In {New Double() {0, 0}, New Double() {0, 0.2}, New Double() {0.1, 0.2}, New Double() {0.1, 0.1}, New Double() {0.2, 0.1}, New Double() {0.2, 0}, New Double() {0, 0}}
