@@ -88,6 +88,25 @@ Public Class ShapeTests
     End Sub
 
     <Fact>
+    Public Sub NumbersReadBackUnderACommaCulture()
+        Dim escrita As String = CreaCapa()
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            ' One layer written under the invariant culture, one under es-ES
+            For Each baseName As String In {escrita, CreaCapa()}
+                Dim sh As New Shape()
+                Assert.True(sh.OpenRead(baseName))
+                sh.LeeRecord(2)
+                Assert.Equal(7.25, CDbl(sh.GetCurrentValueOfField("VAL")))
+                sh.Close()
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SubdividePolygonAndPolylineIntoWeightedPoints()
         Dim pol As New ShapeRecord(TiposShape.Polygon)
         For Each c As Double() In {New Double() {0, 0}, New Double() {0, 0.2}, New Double() {0.1, 0.2}, New Double() {0.1, 0.1}, New Double() {0.2, 0.1}, New Double() {0.2, 0}, New Double() {0, 0}}
