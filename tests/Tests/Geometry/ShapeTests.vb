@@ -107,6 +107,21 @@ Public Class ShapeTests
     End Sub
 
     <Fact>
+    Public Sub RasterizaShapeTakesABlankNumberAsZero()
+        Dim baseName As String = CreaCapa()
+        Dim dbf() As Byte = File.ReadAllBytes(baseName & ".dbf")
+        ' Blanks the "1.5" of record 1
+        Dim k As Integer = Enumerable.Range(0, dbf.Length - 2).First(Function(i) dbf(i) = AscW("1"c) AndAlso dbf(i + 1) = AscW("."c) AndAlso dbf(i + 2) = AscW("5"c))
+        dbf(k) = 32 : dbf(k + 1) = 32 : dbf(k + 2) = 32
+        File.WriteAllBytes(baseName & ".dbf", dbf)
+        Assert.Empty(Shape.RasterizaShape(baseName, New ArrayList From {"VAL"}, 1.0, 1.0, Enumeraciones.TipoVariable.TipoSingle))
+        Dim g As New ModGRN()
+        Assert.Equal("", g.ReadGRNFromFile(Path.Combine(Path.GetDirectoryName(baseName), "VAL.grd")))
+        Assert.Equal(0.0, CDbl(g.GetZ(2, 2)), 5)
+        Assert.Equal(7.25, CDbl(g.GetZ(4, 2)), 5)
+    End Sub
+
+    <Fact>
     Public Sub SubdividePolygonAndPolylineIntoWeightedPoints()
         Dim pol As New ShapeRecord(TiposShape.Polygon)
         For Each c As Double() In {New Double() {0, 0}, New Double() {0, 0.2}, New Double() {0.1, 0.2}, New Double() {0.1, 0.1}, New Double() {0.2, 0.1}, New Double() {0.2, 0}, New Double() {0, 0}}
