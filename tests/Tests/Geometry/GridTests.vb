@@ -71,6 +71,26 @@ Public Class GridTests
         Assert.Equal({4.0, 6.0, 1.0, 3.0}, {CDbl(g.GetZ(1, 1)), CDbl(g.GetZ(3, 1)), CDbl(g.GetZ(1, 2)), CDbl(g.GetZ(3, 2))})
     End Sub
 
+    <Fact>
+    Public Sub AsciiGridReadsBackUnderACommaCulture()
+        Dim dir As String = Carpeta()
+        Malla(Enumeraciones.TipoVariable.TipoSingle, 0.5).WriteToFile(Path.Combine(dir, "a.grd"), VersionesGRNSoportadas.Surfer6ASCII)
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            ' One grid written under the invariant culture, one under es-ES
+            Malla(Enumeraciones.TipoVariable.TipoSingle, 0.5).WriteToFile(Path.Combine(dir, "b.grd"), VersionesGRNSoportadas.Surfer6ASCII)
+            For Each f As String In {"a.grd", "b.grd"}
+                Dim g As New ModGRN()
+                Assert.Equal("", g.ReadGRNFromFile(Path.Combine(dir, f)))
+                Assert.Equal({0.5, 10.5, 0.0, 5.0, 0.5, 510.5}, {g.Xlo, g.Xhi, g.Ylo, g.Yhi, g.Zlo, g.Zhi})
+                Assert.Equal(403.5, CDbl(g.GetZ(4, 5)))
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
+
     ' Two tiles side by side over x 0..20, y 0..5
     Private Shared Function Topo() As ModTopo
         Dim dir As String = Carpeta()
