@@ -91,6 +91,18 @@ Public Class GridTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ModTopoFindsNoTileEastOfTheSet()
+        ' Two rows of two tiles over x 0..20, y 0..10; the second row repeats the first row's files
+        Dim dir As String = Carpeta()
+        Malla(Enumeraciones.TipoVariable.TipoSingle).WriteToFile(Path.Combine(dir, "t1.grd"))
+        Malla(Enumeraciones.TipoVariable.TipoSingle, 10).WriteToFile(Path.Combine(dir, "t2.grd"))
+        File.WriteAllText(Path.Combine(dir, "topo.txt"), "4" & vbCrLf & "4" & vbCrLf & "0,20,2" & vbCrLf & "0,10,2" & vbCrLf & "t1.grd" & vbCrLf & "t2.grd" & vbCrLf & "t1.grd" & vbCrLf & "t2.grd" & vbCrLf)
+        Dim t As New ModTopo()
+        Assert.Empty(t.IniciaTopo(Path.Combine(dir, "topo.txt")))
+        Assert.Equal(Double.NaN, t.SacaAltitud(New PointType(25, 2, 0), TipoInterpolacion.Closest))
+    End Sub
+
     ' Two tiles side by side over x 0..20, y 0..5
     Private Shared Function Topo() As ModTopo
         Dim dir As String = Carpeta()
