@@ -65,6 +65,15 @@ Public Class AttenuationTests
     End Sub
 
     <Fact>
+    Public Sub Table_With_One_Period_Serves_Longer_Periods()
+        Dim m As New ModeloAtenuacion
+        m.NombreModelo = Path.Combine(Carpeta(), "pga.ate")
+        File.WriteAllLines(m.NombreModelo, {"5,7,3", "10,1000,3", "0.0, 0.5", "100,10,1", "1000,100,10", "10000,1000,100"})
+        m.LeeTablaAtenuacion(Ords())
+        Assert.Equal(100, m.Calaca(1, 6, 100, 0).Central, 6)
+    End Sub
+
+    <Fact>
     Public Sub Ordenadas_IntensityLevel_Is_Geometric()
         Dim o As New Ordenadas
         o.Llena(0.01, 1, 0, "g")
