@@ -74,6 +74,17 @@ Public Class AttenuationTests
     End Sub
 
     <Fact>
+    Public Sub Youngs_Site_Picks_Equations_And_Source_Type_Adds_Its_Term()
+        ModeloAtenuacion.MODBI(4).Initialize(4)
+        ' Parametros(1): 0 interface, 1 intraslab; Parametros(2): 0 rock, 1 soil.
+        Dim interfase As New ModeloAtenuacion With {.TipoBuiltIn = 4, .CoefUnidades = 1, .Parametros = New Double() {0, 0, 1, 0}}
+        Dim intraplaca As New ModeloAtenuacion With {.TipoBuiltIn = 4, .CoefUnidades = 1, .Parametros = New Double() {0, 1, 1, 0}}
+        interfase.LeeTablaAtenuacion(Ords()) : intraplaca.LeeTablaAtenuacion(Ords())
+        ' On soil the intraslab source adds 0.3643 to ln y.
+        Assert.Equal(Math.Exp(0.3643), intraplaca.Calaca(0, 7, 50, 30).Central / interfase.Calaca(0, 7, 50, 30).Central, 6)
+    End Sub
+
+    <Fact>
     Public Sub Ordenadas_IntensityLevel_Is_Geometric()
         Dim o As New Ordenadas
         o.Llena(0.01, 1, 0, "g")
