@@ -85,6 +85,19 @@ Public Class AttenuationTests
     End Sub
 
     <Fact>
+    Public Sub AbrahamsonSilva_Deep_Soil_Term_Takes_Rock_Peak_Acceleration()
+        ModeloAtenuacion.MODBI(1).Initialize(1)
+        Dim roca As New ModeloAtenuacion With {.TipoBuiltIn = 1, .CoefUnidades = 981, .Parametros = New Double() {0, 0, 0, 0}}
+        Dim suelo As New ModeloAtenuacion With {.TipoBuiltIn = 1, .CoefUnidades = 981, .Parametros = New Double() {0, 0, 0, 1}}
+        roca.LeeTablaAtenuacion(Ords()) : suelo.LeeTablaAtenuacion(Ords())
+        ' At 0.1 s (period 9) the soil factor is exp(a10 + a11 ln(PGA on rock in g + c5)); PGA is the 0.01 s value.
+        Dim pga As Double = roca.Calaca(0.01, 6.5, 30, 10).Central
+        Dim b As ModelosBuiltIn = ModeloAtenuacion.MODBI(1)
+        Assert.Equal(Math.Exp(b.Coef_10(9) + b.Coef_11(9) * Math.Log(pga + b.Coef_C5(9))),
+                     suelo.Calaca(0.1, 6.5, 30, 10).Central / roca.Calaca(0.1, 6.5, 30, 10).Central, 6)
+    End Sub
+
+    <Fact>
     Public Sub Ordenadas_IntensityLevel_Is_Geometric()
         Dim o As New Ordenadas
         o.Llena(0.01, 1, 0, "g")
