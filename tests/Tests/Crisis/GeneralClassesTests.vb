@@ -90,6 +90,17 @@ Public Class GeneralClassesTests
         Assert.Equal(9, HazardModel.NM)
     End Sub
 
+    <Fact>
+    Public Sub Old_Event_Set_Rates_Follow_The_Source_Rate_Above_Its_Minimum_Magnitude()
+        Dim hm As HazardModel = LeeCorrida()
+        Dim desde55() As EscenarioSismico = hm.GeneraEscenariosAntiguo(5.5)
+        ' The same source restated from M0 = 5.5 with its rate there gives the same events.
+        hm.Reg(1).DatPoiss.Lambda0 = hm.Reg(1).DatPoiss.Lambda(5.5)
+        hm.Reg(1).DatPoiss.M0 = 5.5
+        Dim propia() As EscenarioSismico = hm.GeneraEscenariosAntiguo(5.5)
+        Assert.Equal(1.0, propia.Skip(1).Sum(Function(e) e.FrecuenciaAnual) / desde55.Skip(1).Sum(Function(e) e.FrecuenciaAnual), 9)
+    End Sub
+
     ' Rates at the SitioKN site after ValidarDatos has read the table of the run.
     Private Shared Function Tasas(hm As HazardModel, neps As Integer, fileEps As Short, fileDes As Short) As HazardResults
         Assert.True(hm.ValidarDatos(New ListBox))
