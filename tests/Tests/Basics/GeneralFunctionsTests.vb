@@ -36,6 +36,11 @@ Public Class GeneralFunctionsTests
     End Sub
 
     <Fact>
+    Public Sub QuitaExtension_Of_A_Bare_Name_Stays_In_The_Current_Folder()
+        Assert.Equal("corrida", Text.QuitaExtension("corrida.dat"))
+    End Sub
+
+    <Fact>
     Public Sub QuitaPath_Takes_Name_After_Last_Slash()
         Assert.Equal("Atenuacion.atn", Text.QuitaPath("/tmp/modelos/Atenuacion.atn"))
     End Sub
