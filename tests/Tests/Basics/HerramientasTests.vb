@@ -41,4 +41,15 @@ Public Class HerramientasTests
         Assert.Contains("<Vacio />", File.ReadAllText(archivo))
         File.Delete(archivo)
     End Sub
+
+    <Fact>
+    Public Sub XmlRW_Reads_Element_Without_Content_As_Empty_Leaf()
+        Dim archivo = Path.Combine(Path.GetTempPath(), "xmlrw_" & Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(archivo, "<Config>" & vbLf & "  <Vacio></Vacio>" & vbLf & "  <Idioma>es</Idioma>" & vbLf & "</Config>")
+        Dim leido As New xmlRW()
+        leido.readXML(archivo)
+        leido.writeXML(archivo)
+        Assert.Contains("<Vacio />", File.ReadAllText(archivo))
+        File.Delete(archivo)
+    End Sub
 End Class
