@@ -213,4 +213,23 @@ Public Class CapraProyectoTests
         Assert.Equal("El archivo no existe", leido.readXML(archivo & ".no"))
         File.Delete(archivo)
     End Sub
+
+    <Fact>
+    Public Sub MetadatosCPR_Writes_Iso_Dates_And_Point_Decimals_Under_Comma_Culture()
+        Dim dir = Carpeta()
+        Dim mapa = Poligonos(Path.Combine(dir, "expo_Riesgo"), New Object(,) {{"OID", "N", 10, 0}}, {Cuadro(10, 20, 0.5)}, {New Object() {1}})
+        Dim cpr As New ClaseProyectoCapra
+        cpr.AddMapaRiesgo(mapa)
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Dim md As New MetadatosCPR(cpr)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Dim texto = File.ReadAllText(mapa & ".xml")
+        Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(texto, "<gco:Date>\d{4}-\d{2}-\d{2}</gco:Date>").Count)
+        Assert.Contains("<gco:Decimal>10.5</gco:Decimal>", texto)
+        Directory.Delete(dir, True)
+    End Sub
 End Class
