@@ -232,4 +232,14 @@ Public Class CapraProyectoTests
         Assert.Contains("<gco:Decimal>10.5</gco:Decimal>", texto)
         Directory.Delete(dir, True)
     End Sub
+
+    <Fact>
+    Public Sub Res_File_For_Humana_Lists_Only_Human_Critical_Scenarios()
+        Dim dir = Carpeta()
+        Dim rc As New ResultadosCapra(0, 0)
+        rc.PeoresFisica.Add(New ResultadosEscenarioParciales(New PerdidaColectivaMultiple, 0.01, "E7", 7, 2))
+        rc.EscribeResultados(Path.Combine(dir, "run"), ClaseDePerdida.Humana)
+        Assert.EndsWith("Nombre", File.ReadAllLines(Path.Combine(dir, "run_Humana.res")).Last())
+        Directory.Delete(dir, True)
+    End Sub
 End Class
