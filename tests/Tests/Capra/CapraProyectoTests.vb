@@ -242,4 +242,15 @@ Public Class CapraProyectoTests
         Assert.EndsWith("Nombre", File.ReadAllLines(Path.Combine(dir, "run_Humana.res")).Last())
         Directory.Delete(dir, True)
     End Sub
+
+    <Fact>
+    Public Sub XmlRW_Capra_Reads_Unindented_File_With_Its_Branches()
+        Dim archivo = Path.Combine(Path.GetTempPath(), "capra_xmlrw_" & Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(archivo, "<WELTEZO><Db><Host>localhost</Host></Db></WELTEZO>")
+        Dim leido As New WELTEZO.Capra.xmlRW()
+        leido.readXML(archivo)
+        leido.writeXML(archivo)
+        Assert.Contains("<Db>", File.ReadAllText(archivo))
+        File.Delete(archivo)
+    End Sub
 End Class
