@@ -253,4 +253,17 @@ Public Class CapraProyectoTests
         Assert.Contains("<Db>", File.ReadAllText(archivo))
         File.Delete(archivo)
     End Sub
+
+    <Fact>
+    Public Sub XmlRW_Capra_Writes_The_Same_Map_Twice()
+        Dim archivo = Path.Combine(Path.GetTempPath(), "capra_xmlrw_" & Guid.NewGuid().ToString("N") & ".xml")
+        Dim xml As New WELTEZO.Capra.xmlRW()
+        xml.addKE("Host", "localhost", xml.addKE("WELTEZO", "", 0, True))
+        xml.writeXML(archivo)
+        xml.writeXML(archivo)
+        Dim leido As New WELTEZO.Capra.xmlRW()
+        leido.readXML(archivo)
+        Assert.Equal("localhost", leido.getValue("Host"))
+        File.Delete(archivo)
+    End Sub
 End Class
