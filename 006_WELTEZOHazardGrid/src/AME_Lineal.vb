@@ -213,7 +213,12 @@ Public Class AMELineal
                                                         IO.FileAccess.Read)
 
             Dim br As New System.IO.BinaryReader(CType(mvarFs, System.IO.Stream))
-            ReadHead(br)
+            Try
+                ReadHead(br)
+            Catch
+                mvarFs.Close()
+                Throw
+            End Try
 
 
             'Dimension the pointers to the scenarios of the file
