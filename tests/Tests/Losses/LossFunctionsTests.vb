@@ -129,4 +129,12 @@ Public Class LossFunctionsTests
         am.Activa = False
         Assert.Null(am.GetMayoresEscenarios(ClaseDePerdida.Total, 3, 1, Criterio.MayorPerdida))
     End Sub
+
+    <Fact>
+    Public Sub BrutaANeta_Total_Loss_Pays_The_Layer()
+        ' Deductible 10 % and limit 60 on 100 of exposure: the layer from 10 to 60.
+        Dim neta = New PerdidaIndividual(99.999, 1, 100, 0, 0).BrutaANeta(New CondicionesDeSeguro(100, 60, 10, 0, 100, False))
+        Assert.Equal(50, neta.Esperanza, 9)
+        Assert.Equal(50, neta.ValorExpuesto, 9)
+    End Sub
 End Class
