@@ -137,4 +137,12 @@ Public Class LossFunctionsTests
         Assert.Equal(50, neta.Esperanza, 9)
         Assert.Equal(50, neta.ValorExpuesto, 9)
     End Sub
+
+    <Fact>
+    Public Sub NuaBeta_Limit_Above_Every_Exposure()
+        Dim am = Amenaza({0.01, 0.1}, {60, 20}, {35, 15})
+        ' No loss exceeds the exposure of 100, so the rate at the limit of 200 is 0.
+        Dim tasa = PMLFunctions.BetaAnu(50, ClaseDePerdida.Total, {Nothing, am}, 0)(0)
+        Assert.Equal(50, PMLFunctions.NuaBeta(tasa, 200, ClaseDePerdida.Total, {Nothing, am}, 0, 0), 3)
+    End Sub
 End Class
