@@ -254,4 +254,19 @@ Public Class HazardFilesTests
         Assert.Equal(250.0, r.GetIntensidad(1, 1, 1, P(0.5, 0.5), Nothing), 6)
     End Sub
 
+    <Fact> Public Sub HazardGridAntiguo_IgualaCon_CopyReadsTheScenarioAgain()
+        Dim f As String = Path.Combine(Carpeta(), "antiguo.ame")
+        Dim h As New HazardGridAntiguo
+        h.OpenWrite(f, TipoVariable.TipoSingle, TipoAmenaza.Sismo, TipoDistribucion.LogNormal, 1, 1, 2, {0, 0.01}, {"", "A"}, New MetaDatosCAPRA)
+        h.AddGRN(Malla(1, 100, 200, 300, 400))
+        h.AddGRN(Malla(1, 0.5, 0.5, 0.5, 0.5))
+        h.Close()
+        Dim r As New HazardGridAntiguo
+        Assert.True(r.OpenRead(f))
+        Assert.Equal(250.0, r.GetIntensidad(1, 1, 1, P(0.5, 0.5), Nothing), 6)
+        Dim c As New HazardGridAntiguo
+        c.IgualaCon(r)
+        Assert.Equal(250.0, c.GetIntensidad(1, 1, 1, P(0.5, 0.5), Nothing), 6)
+    End Sub
+
 End Class
