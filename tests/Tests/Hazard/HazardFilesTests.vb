@@ -269,4 +269,10 @@ Public Class HazardFilesTests
         Assert.Equal(250.0, c.GetIntensidad(1, 1, 1, P(0.5, 0.5), Nothing), 6)
     End Sub
 
+    <Fact> Public Sub SismoParametrico_BuiltFromItsFields_UsesTheFirstModel()
+        Dim foco As New ParamJB(Triangulo.LlenaConVertices(P(0.4, 0.4), P(0.6, 0.4), P(0.5, 0.6)), New PointType(0.5, 0.5, -10), 0, 0, 1, 1)
+        Dim s As New SismoParametrico(New GridHeader(2, 2, 0, 1, 0, 1, 0, 0), foco, P(0, 0), Modelo(), 6.5, TipoSource.Punto, 0, 0)
+        Assert.Equal(200.0, s.GetIntensidad(P(0.5, 0.5), 2, 1, {Nothing, Modelo()}, {0, 0.5, 1.0}), 6)
+    End Sub
+
 End Class
