@@ -498,6 +498,7 @@ Public Class AMELineal
         ame = New AMELineal()
 
         ame.OpenRead(rutames)
+        Try
         ReDim Grids(NumPeriods)
 
         'Generates grid for each period in periods
@@ -526,8 +527,10 @@ Public Class AMELineal
             End If
         Next
 
-        ame.Close()
         Return Grids
+        Finally
+            ame.Close()
+        End Try
     End Function
 
     Public Overrides Function DrawPureBitMap(ByVal width As Integer, ByVal height As Integer, ByVal zoom As BoundingBox, ByVal numEscenario As Integer, ByVal numIntensity As Integer, ByVal numMoment As Integer, ByVal ce As ColorStructure) As System.Drawing.Bitmap
