@@ -268,8 +268,11 @@ Public Class frmAbrir
 
     Private Sub frmAbrir_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
-        ' Closing is cancelled so the form is never disposed. It is only hidden.
-        e.Cancel = True
+        ' Closing is cancelled, unless Windows shuts down or the application exits, so the form
+        ' is not disposed. It is only hidden.
+        If e.CloseReason <> System.Windows.Forms.CloseReason.WindowsShutDown AndAlso e.CloseReason <> System.Windows.Forms.CloseReason.ApplicationExitCall Then
+            e.Cancel = True
+        End If
 
         CerrarVentana()
 
