@@ -121,9 +121,11 @@ Salir:
     End Sub
 
     Private Sub frmGuardar_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' Closing is cancelled and the form is only hidden, so the same instance can be shown
-        ' again.
-        e.Cancel = True
+        ' Unless Windows shuts down or the application exits, closing is cancelled and the form
+        ' is only hidden, so the same instance can be shown again.
+        If e.CloseReason <> System.Windows.Forms.CloseReason.WindowsShutDown AndAlso e.CloseReason <> System.Windows.Forms.CloseReason.ApplicationExitCall Then
+            e.Cancel = True
+        End If
         CerrarVentana()
     End Sub
 
