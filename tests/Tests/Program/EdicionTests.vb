@@ -457,6 +457,30 @@ Public Class EdicionTests
     End Sub
 
     <Fact>
+    Public Sub Leaving_Datos_Empiricos_Logged_In_Takes_The_Boxes_Past_The_Stored_Physical_Parameters()
+        ' The server's function of the same hazard and method has human parameters only.
+        ConexionTests.Filas()
+        CalcVulTests.Ejecuta("DELETE FROM FUNCTIONS WHERE ID_fvu = 9102 OR (ID_Ame = 1 AND MetPhy = 12); DELETE FROM FUNCTION_PARAMETERS WHERE ID_fvu = 9102;" &
+                "INSERT INTO FUNCTIONS VALUES (9102, 1, 'Empirica', 12, 4, 'S_Empirica(g).fvu', 1, 1, 1, 'ana', NULL);" &
+                "INSERT INTO FUNCTION_PARAMETERS VALUES (9102, 'H', 0, 'Gamma0', 0.5, ''), (9102, 'H', 1, 'Rho', 2, '');")
+        Dim Restaura = ConexionTests.BibliotecaVacia()
+        Try
+            ConexionTests.Entrar("capravul", "capravul")
+            Editar(Funcion("Empirica4"))
+            Programa.Ui(Sub()
+                            P.cbTipoCalc.SelectedIndex = TipoMetodoVul.Datos_empiricos
+                            Programa.Clic(P.btAplicarFun)
+                            P.cbTipoCalc.SelectedIndex = TipoMetodoVul.Vulnerability_1
+                            Programa.Clic(P.btAplicarFun)
+                        End Sub)
+            Iguales(MDRSegunCajas(), Curva("MDR"))
+        Finally
+            Restaura()
+            CalcVulTests.Ejecuta("DELETE FROM FUNCTIONS WHERE ID_fvu = 9102; DELETE FROM FUNCTION_PARAMETERS WHERE ID_fvu = 9102;")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Zoom_And_Move_Take_The_Drag_And_Redraw_Shows_The_Whole_Curve()
         Editar(Funcion("Zoom"))
         Dim Escala = Function() Programa.Ui(Function() {P.zgcGrafica.GraphPane.XAxis.Scale.Min, P.zgcGrafica.GraphPane.XAxis.Scale.Max, P.zgcGrafica.GraphPane.YAxis.Scale.Min, P.zgcGrafica.GraphPane.YAxis.Scale.Max})
