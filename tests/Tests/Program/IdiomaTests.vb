@@ -47,6 +47,40 @@ Public Class IdiomaTests
     End Sub
 
     <Fact>
+    Public Sub Choosing_A_Language_Keeps_The_Running_Language_Where_The_Formats_Differ()
+        Dim P = Programa.Principal
+        Dim Antes = GetSetting("CAPRASIG", "CAPRAVul", "LENGUAJE", "")
+        Dim Despues As String = Nothing, Hecho As Boolean
+        Try
+            Assert.True(Programa.ConVentana(Of frmAyuda)(Sub() Programa.Clic(P.btAyuda),
+                Function(f As frmAyuda)
+                    If Hecho Then Return False
+                    Hecho = True
+                    Dim Hilo = Threading.Thread.CurrentThread
+                    Dim Cultura = Hilo.CurrentCulture, CulturaUI = Hilo.CurrentUICulture
+                    Hilo.CurrentCulture = New CultureInfo("es-CO")
+                    Hilo.CurrentUICulture = New CultureInfo("en-US")
+                    Try
+                        Programa.Clic(f.lbIdioma)
+                        ConMensaje(Sub()
+                                       Programa.Clic(f.lbEsp)
+                                       Despues = Hilo.CurrentUICulture.Name
+                                   End Sub, DialogResult.OK)
+                    Finally
+                        Hilo.CurrentCulture = Cultura
+                        Hilo.CurrentUICulture = CulturaUI
+                    End Try
+                    f.Hide()
+                    Return True
+                End Function))
+            Assert.Equal("es-CO", GetSetting("CAPRASIG", "CAPRAVul", "LENGUAJE"))
+        Finally
+            If Antes = "" Then DeleteSetting("CAPRASIG", "CAPRAVul", "LENGUAJE") Else SaveSetting("CAPRASIG", "CAPRAVul", "LENGUAJE", Antes)
+        End Try
+        Assert.Equal("en-US", Despues)
+    End Sub
+
+    <Fact>
     Public Sub In_English_The_Search_Button_Starts_The_Server_Search()
         Dim P = Programa.Principal
         ConexionTests.Filas()
