@@ -248,6 +248,26 @@ Public Class ConexionTests
     End Sub
 
     <Fact>
+    Public Sub Tutor_Show_Login_Opens_The_Login_Form()
+        Dim P = Programa.Principal
+        Dim Tutor = Programa.Ui(Function() New Tutoring())
+        Dim Visto As Boolean
+        Programa.Ui(Sub() P.cbUserID.Checked = False)
+        Tutor.MostrarPass()
+        For i = 1 To 50
+            Visto = Programa.Ui(Function()
+                                    Dim f = Programa.Ventana(Of frmUserID)()
+                                    If f Is Nothing OrElse Not f.Visible Then Return False
+                                    Programa.Clic(f.btCancelar)
+                                    Return True
+                                End Function)
+            If Visto Then Exit For
+            Programa.Espera(100)
+        Next
+        Assert.True(Visto)
+    End Sub
+
+    <Fact>
     Public Sub Online_Explorer_Click_Keeps_The_Program_And_The_Pop_Up()
         Dim P = Programa.Principal
         Dim Abierto As Boolean
