@@ -213,7 +213,12 @@ Public Class AMELineal
                                                         IO.FileAccess.Read)
 
             Dim br As New System.IO.BinaryReader(CType(mvarFs, System.IO.Stream))
-            ReadHead(br)
+            Try
+                ReadHead(br)
+            Catch
+                mvarFs.Close()
+                Throw
+            End Try
 
 
             'Dimension the pointers to the scenarios of the file
@@ -493,6 +498,7 @@ Public Class AMELineal
         ame = New AMELineal()
 
         ame.OpenRead(rutames)
+        Try
         ReDim Grids(NumPeriods)
 
         'Generates grid for each period in periods
@@ -521,8 +527,10 @@ Public Class AMELineal
             End If
         Next
 
-        ame.Close()
         Return Grids
+        Finally
+            ame.Close()
+        End Try
     End Function
 
     Public Overrides Function DrawPureBitMap(ByVal width As Integer, ByVal height As Integer, ByVal zoom As BoundingBox, ByVal numEscenario As Integer, ByVal numIntensity As Integer, ByVal numMoment As Integer, ByVal ce As ColorStructure) As System.Drawing.Bitmap

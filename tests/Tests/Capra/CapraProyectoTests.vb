@@ -213,4 +213,57 @@ Public Class CapraProyectoTests
         Assert.Equal("El archivo no existe", leido.readXML(archivo & ".no"))
         File.Delete(archivo)
     End Sub
+
+    <Fact>
+    Public Sub MetadatosCPR_Writes_Iso_Dates_And_Point_Decimals_Under_Comma_Culture()
+        Dim dir = Carpeta()
+        Dim mapa = Poligonos(Path.Combine(dir, "expo_Riesgo"), New Object(,) {{"OID", "N", 10, 0}}, {Cuadro(10, 20, 0.5)}, {New Object() {1}})
+        Dim cpr As New ClaseProyectoCapra
+        cpr.AddMapaRiesgo(mapa)
+        Dim cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            Dim md As New MetadatosCPR(cpr)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+        Dim texto = File.ReadAllText(mapa & ".xml")
+        Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(texto, "<gco:Date>\d{4}-\d{2}-\d{2}</gco:Date>").Count)
+        Assert.Contains("<gco:Decimal>10.5</gco:Decimal>", texto)
+        Directory.Delete(dir, True)
+    End Sub
+
+    <Fact>
+    Public Sub Res_File_For_Humana_Lists_Only_Human_Critical_Scenarios()
+        Dim dir = Carpeta()
+        Dim rc As New ResultadosCapra(0, 0)
+        rc.PeoresFisica.Add(New ResultadosEscenarioParciales(New PerdidaColectivaMultiple, 0.01, "E7", 7, 2))
+        rc.EscribeResultados(Path.Combine(dir, "run"), ClaseDePerdida.Humana)
+        Assert.EndsWith("Nombre", File.ReadAllLines(Path.Combine(dir, "run_Humana.res")).Last())
+        Directory.Delete(dir, True)
+    End Sub
+
+    <Fact>
+    Public Sub XmlRW_Capra_Reads_Unindented_File_With_Its_Branches()
+        Dim archivo = Path.Combine(Path.GetTempPath(), "capra_xmlrw_" & Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(archivo, "<WELTEZO><Db><Host>localhost</Host></Db></WELTEZO>")
+        Dim leido As New WELTEZO.Capra.xmlRW()
+        leido.readXML(archivo)
+        leido.writeXML(archivo)
+        Assert.Contains("<Db>", File.ReadAllText(archivo))
+        File.Delete(archivo)
+    End Sub
+
+    <Fact>
+    Public Sub XmlRW_Capra_Writes_The_Same_Map_Twice()
+        Dim archivo = Path.Combine(Path.GetTempPath(), "capra_xmlrw_" & Guid.NewGuid().ToString("N") & ".xml")
+        Dim xml As New WELTEZO.Capra.xmlRW()
+        xml.addKE("Host", "localhost", xml.addKE("WELTEZO", "", 0, True))
+        xml.writeXML(archivo)
+        xml.writeXML(archivo)
+        Dim leido As New WELTEZO.Capra.xmlRW()
+        leido.readXML(archivo)
+        Assert.Equal("localhost", leido.getValue("Host"))
+        File.Delete(archivo)
+    End Sub
 End Class

@@ -65,6 +65,39 @@ Public Class AttenuationTests
     End Sub
 
     <Fact>
+    Public Sub Table_With_One_Period_Serves_Longer_Periods()
+        Dim m As New ModeloAtenuacion
+        m.NombreModelo = Path.Combine(Carpeta(), "pga.ate")
+        File.WriteAllLines(m.NombreModelo, {"5,7,3", "10,1000,3", "0.0, 0.5", "100,10,1", "1000,100,10", "10000,1000,100"})
+        m.LeeTablaAtenuacion(Ords())
+        Assert.Equal(100, m.Calaca(1, 6, 100, 0).Central, 6)
+    End Sub
+
+    <Fact>
+    Public Sub Youngs_Site_Picks_Equations_And_Source_Type_Adds_Its_Term()
+        ModeloAtenuacion.MODBI(4).Initialize(4)
+        ' Parametros(1): 0 interface, 1 intraslab; Parametros(2): 0 rock, 1 soil.
+        Dim interfase As New ModeloAtenuacion With {.TipoBuiltIn = 4, .CoefUnidades = 1, .Parametros = New Double() {0, 0, 1, 0}}
+        Dim intraplaca As New ModeloAtenuacion With {.TipoBuiltIn = 4, .CoefUnidades = 1, .Parametros = New Double() {0, 1, 1, 0}}
+        interfase.LeeTablaAtenuacion(Ords()) : intraplaca.LeeTablaAtenuacion(Ords())
+        ' On soil the intraslab source adds 0.3643 to ln y.
+        Assert.Equal(Math.Exp(0.3643), intraplaca.Calaca(0, 7, 50, 30).Central / interfase.Calaca(0, 7, 50, 30).Central, 6)
+    End Sub
+
+    <Fact>
+    Public Sub AbrahamsonSilva_Deep_Soil_Term_Takes_Rock_Peak_Acceleration()
+        ModeloAtenuacion.MODBI(1).Initialize(1)
+        Dim roca As New ModeloAtenuacion With {.TipoBuiltIn = 1, .CoefUnidades = 981, .Parametros = New Double() {0, 0, 0, 0}}
+        Dim suelo As New ModeloAtenuacion With {.TipoBuiltIn = 1, .CoefUnidades = 981, .Parametros = New Double() {0, 0, 0, 1}}
+        roca.LeeTablaAtenuacion(Ords()) : suelo.LeeTablaAtenuacion(Ords())
+        ' At 0.1 s (period 9) the soil factor is exp(a10 + a11 ln(PGA on rock in g + c5)); PGA is the 0.01 s value.
+        Dim pga As Double = roca.Calaca(0.01, 6.5, 30, 10).Central
+        Dim b As ModelosBuiltIn = ModeloAtenuacion.MODBI(1)
+        Assert.Equal(Math.Exp(b.Coef_10(9) + b.Coef_11(9) * Math.Log(pga + b.Coef_C5(9))),
+                     suelo.Calaca(0.1, 6.5, 30, 10).Central / roca.Calaca(0.1, 6.5, 30, 10).Central, 6)
+    End Sub
+
+    <Fact>
     Public Sub Ordenadas_IntensityLevel_Is_Geometric()
         Dim o As New Ordenadas
         o.Llena(0.01, 1, 0, "g")

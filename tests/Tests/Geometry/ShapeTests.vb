@@ -70,6 +70,58 @@ Public Class ShapeTests
     End Sub
 
     <Fact>
+    Public Sub AccentedNamesAndTextsReadBack()
+        Dim baseName As String = Path.Combine(Path.GetTempPath(), "geo_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(baseName)
+        baseName = Path.Combine(baseName, "capa")
+        Dim sh As New Shape()
+        sh.OpenCreate(baseName, TiposShape.Punto, New ArrayList From {New DBFFieldDescriptor("AÑO", "C"c, 10, 0), New DBFFieldDescriptor("VAL", "N"c, 10, 2)})
+        Dim rec As New ShapeRecord(TiposShape.Punto)
+        rec.AddPoint(New PointType(1, 1, 0))
+        sh.AddRecord(sh.CreateDBFRecord(32, New Object() {Nothing, "Peña", 7.25}, 2), rec)
+        sh.Close()
+        sh = New Shape()
+        Assert.True(sh.OpenRead(baseName))
+        Assert.Equal("Peña", Trim(CStr(sh.GetCurrentValueOfField("AÑO"))))
+        Assert.Equal(7.25, CDbl(sh.GetCurrentValueOfField("VAL")))
+        sh.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NumbersReadBackUnderACommaCulture()
+        Dim escrita As String = CreaCapa()
+        Dim cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+        Try
+            ' One layer written under the invariant culture, one under es-ES
+            For Each baseName As String In {escrita, CreaCapa()}
+                Dim sh As New Shape()
+                Assert.True(sh.OpenRead(baseName))
+                sh.LeeRecord(2)
+                Assert.Equal(7.25, CDbl(sh.GetCurrentValueOfField("VAL")))
+                sh.Close()
+            Next
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = cultura
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RasterizaShapeTakesABlankNumberAsZero()
+        Dim baseName As String = CreaCapa()
+        Dim dbf() As Byte = File.ReadAllBytes(baseName & ".dbf")
+        ' Blanks the "1.5" of record 1
+        Dim k As Integer = Enumerable.Range(0, dbf.Length - 2).First(Function(i) dbf(i) = AscW("1"c) AndAlso dbf(i + 1) = AscW("."c) AndAlso dbf(i + 2) = AscW("5"c))
+        dbf(k) = 32 : dbf(k + 1) = 32 : dbf(k + 2) = 32
+        File.WriteAllBytes(baseName & ".dbf", dbf)
+        Assert.Empty(Shape.RasterizaShape(baseName, New ArrayList From {"VAL"}, 1.0, 1.0, Enumeraciones.TipoVariable.TipoSingle))
+        Dim g As New ModGRN()
+        Assert.Equal("", g.ReadGRNFromFile(Path.Combine(Path.GetDirectoryName(baseName), "VAL.grd")))
+        Assert.Equal(0.0, CDbl(g.GetZ(2, 2)), 5)
+        Assert.Equal(7.25, CDbl(g.GetZ(4, 2)), 5)
+    End Sub
+
+    <Fact>
     Public Sub SubdividePolygonAndPolylineIntoWeightedPoints()
         Dim pol As New ShapeRecord(TiposShape.Polygon)
         For Each c As Double() In {New Double() {0, 0}, New Double() {0, 0.2}, New Double() {0.1, 0.2}, New Double() {0.1, 0.1}, New Double() {0.2, 0.1}, New Double() {0.2, 0}, New Double() {0, 0}}

@@ -240,4 +240,39 @@ Public Class HazardFilesTests
         Assert.Equal(0.7, r.GetIntensidad(1, 2, 2, P(0.5, 0.5), Nothing), 6)
     End Sub
 
+    <Fact> Public Sub HazardGridAntiguo_UpdateBounds_FileStillReadsBack()
+        Dim f As String = Path.Combine(Carpeta(), "antiguo.ame")
+        Dim h As New HazardGridAntiguo
+        h.OpenWrite(f, TipoVariable.TipoSingle, TipoAmenaza.Sismo, TipoDistribucion.LogNormal, 1, 1, 2, {0, 0.01}, {"", "A"}, New MetaDatosCAPRA)
+        h.AddGRN(Malla(1, 100, 200, 300, 400))
+        h.AddGRN(Malla(1, 0.5, 0.5, 0.5, 0.5))
+        h.UpdateBounds(New BoundingBox(0, 1, 0, 1))
+        h.Close()
+        Dim r As New HazardGridAntiguo
+        Assert.True(r.OpenRead(f))
+        Assert.Equal("A", r.ScenarioName(1))
+        Assert.Equal(250.0, r.GetIntensidad(1, 1, 1, P(0.5, 0.5), Nothing), 6)
+    End Sub
+
+    <Fact> Public Sub HazardGridAntiguo_IgualaCon_CopyReadsTheScenarioAgain()
+        Dim f As String = Path.Combine(Carpeta(), "antiguo.ame")
+        Dim h As New HazardGridAntiguo
+        h.OpenWrite(f, TipoVariable.TipoSingle, TipoAmenaza.Sismo, TipoDistribucion.LogNormal, 1, 1, 2, {0, 0.01}, {"", "A"}, New MetaDatosCAPRA)
+        h.AddGRN(Malla(1, 100, 200, 300, 400))
+        h.AddGRN(Malla(1, 0.5, 0.5, 0.5, 0.5))
+        h.Close()
+        Dim r As New HazardGridAntiguo
+        Assert.True(r.OpenRead(f))
+        Assert.Equal(250.0, r.GetIntensidad(1, 1, 1, P(0.5, 0.5), Nothing), 6)
+        Dim c As New HazardGridAntiguo
+        c.IgualaCon(r)
+        Assert.Equal(250.0, c.GetIntensidad(1, 1, 1, P(0.5, 0.5), Nothing), 6)
+    End Sub
+
+    <Fact> Public Sub SismoParametrico_BuiltFromItsFields_UsesTheFirstModel()
+        Dim foco As New ParamJB(Triangulo.LlenaConVertices(P(0.4, 0.4), P(0.6, 0.4), P(0.5, 0.6)), New PointType(0.5, 0.5, -10), 0, 0, 1, 1)
+        Dim s As New SismoParametrico(New GridHeader(2, 2, 0, 1, 0, 1, 0, 0), foco, P(0, 0), Modelo(), 6.5, TipoSource.Punto, 0, 0)
+        Assert.Equal(200.0, s.GetIntensidad(P(0.5, 0.5), 2, 1, {Nothing, Modelo()}, {0, 0.5, 1.0}), 6)
+    End Sub
+
 End Class

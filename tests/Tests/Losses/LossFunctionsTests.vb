@@ -129,4 +129,20 @@ Public Class LossFunctionsTests
         am.Activa = False
         Assert.Null(am.GetMayoresEscenarios(ClaseDePerdida.Total, 3, 1, Criterio.MayorPerdida))
     End Sub
+
+    <Fact>
+    Public Sub BrutaANeta_Total_Loss_Pays_The_Layer()
+        ' Deductible 10 % and limit 60 on 100 of exposure: the layer from 10 to 60.
+        Dim neta = New PerdidaIndividual(99.999, 1, 100, 0, 0).BrutaANeta(New CondicionesDeSeguro(100, 60, 10, 0, 100, False))
+        Assert.Equal(50, neta.Esperanza, 9)
+        Assert.Equal(50, neta.ValorExpuesto, 9)
+    End Sub
+
+    <Fact>
+    Public Sub NuaBeta_Limit_Above_Every_Exposure()
+        Dim am = Amenaza({0.01, 0.1}, {60, 20}, {35, 15})
+        ' No loss exceeds the exposure of 100, so the rate at the limit of 200 is 0.
+        Dim tasa = PMLFunctions.BetaAnu(50, ClaseDePerdida.Total, {Nothing, am}, 0)(0)
+        Assert.Equal(50, PMLFunctions.NuaBeta(tasa, 200, ClaseDePerdida.Total, {Nothing, am}, 0, 0), 3)
+    End Sub
 End Class
