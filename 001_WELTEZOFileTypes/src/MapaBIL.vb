@@ -108,7 +108,7 @@ Imports WELTEZO.Geometry.Grid.MallaGrid
         Public Function Lee(ByVal ArchivoBase As String) As Boolean
             ' Lee del archivo ArchivoBase.HDR la informacion del objeto HDR
             Dim NroParametros, NHdrFile As Integer
-            Dim NombreArchivo, Linea, SlipItBySpanish() As String
+            Dim NombreArchivo, Linea, Partes() As String
             Dim Palabra As String
             Dim ip As Integer
 
@@ -121,31 +121,31 @@ Imports WELTEZO.Geometry.Grid.MallaGrid
             Do
                 Linea = LineInput(NHdrFile)
                 If Trim(Linea) <> "" Then
-                    SlipItBySpanish = Split(Linea, " ")
+                    Partes = Split(Linea, " ")
                     ' The value is the last token, so runs of spaces between key and value, which
                     ' Split turns into empty strings, do no harm.
-                    NroParametros = UBound(SlipItBySpanish)
+                    NroParametros = UBound(Partes)
                     ' Keys are matched case-sensitively. Unknown keys are ignored, and missing
                     ' keys keep the values they already had.
-                    Select Case SlipItBySpanish(0)
-                        Case "BYTEORDER" : BYTEORDER = SlipItBySpanish(NroParametros)
-                        Case "NROWS" : NROWS = SlipItBySpanish(NroParametros)
-                        Case "NCOLS" : NCOLS = SlipItBySpanish(NroParametros)
-                        Case "NBANDS" : NBANDS = SlipItBySpanish(NroParametros)
+                    Select Case Partes(0)
+                        Case "BYTEORDER" : BYTEORDER = Partes(NroParametros)
+                        Case "NROWS" : NROWS = Partes(NroParametros)
+                        Case "NCOLS" : NCOLS = Partes(NroParametros)
+                        Case "NBANDS" : NBANDS = Partes(NroParametros)
                         ' Val reads a period as the decimal separator whatever the culture and
                         ' gives 0 on text it cannot read. The implicit string conversions on the
                         ' other keys throw instead.
-                        Case "NBITS" : NBITS = Val(SlipItBySpanish(NroParametros))
-                        Case "ULXMAP" : ULXMAP = SlipItBySpanish(NroParametros)
-                        Case "ULYMAP" : ULYMAP = SlipItBySpanish(NroParametros)
-                        Case "XDIM" : XDIM = SlipItBySpanish(NroParametros)
-                        Case "YDIM" : YDIM = Val(SlipItBySpanish(NroParametros))
-                        Case "LAYOUT" : LAYOUT = SlipItBySpanish(NroParametros)
-                        Case "SKIPBYTES" : SKIPBYTES = SlipItBySpanish(NroParametros)
-                        Case "NODATA" : NODATA = SlipItBySpanish(NroParametros)
-                        Case "BANDROWBYTES" : BANDROWBYTES = SlipItBySpanish(NroParametros)
-                        Case "TOTALROWBYTES" : TOTALROWBYTES = SlipItBySpanish(NroParametros)
-                        Case "BANDGAPBYTES" : BANDGAPBYTES = SlipItBySpanish(NroParametros)
+                        Case "NBITS" : NBITS = Val(Partes(NroParametros))
+                        Case "ULXMAP" : ULXMAP = Partes(NroParametros)
+                        Case "ULYMAP" : ULYMAP = Partes(NroParametros)
+                        Case "XDIM" : XDIM = Partes(NroParametros)
+                        Case "YDIM" : YDIM = Val(Partes(NroParametros))
+                        Case "LAYOUT" : LAYOUT = Partes(NroParametros)
+                        Case "SKIPBYTES" : SKIPBYTES = Partes(NroParametros)
+                        Case "NODATA" : NODATA = Partes(NroParametros)
+                        Case "BANDROWBYTES" : BANDROWBYTES = Partes(NroParametros)
+                        Case "TOTALROWBYTES" : TOTALROWBYTES = Partes(NroParametros)
+                        Case "BANDGAPBYTES" : BANDGAPBYTES = Partes(NroParametros)
                     End Select
                 End If
             Loop While Not EOF(NHdrFile)

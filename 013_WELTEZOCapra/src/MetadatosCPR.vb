@@ -204,8 +204,8 @@ Public Class MetadatosCPR
                 PalabraClave = PalabraClave & "Tipo de análisis: " & cpr.mvarTipoAnalisis & vbNewLine & vbNewLine
                 PalabraClave = PalabraClave & vbNewLine & "los archivos empleados se listan en la información suplementaria" & vbNewLine & vbNewLine
 
-                For nRegioneal = 1 To cpr.NumTemporalidades
-                    PalabraClave = PalabraClave & "Temporalidad " & nRegioneal & vbNewLine
+                For nTemporalidad = 1 To cpr.NumTemporalidades
+                    PalabraClave = PalabraClave & "Temporalidad " & nTemporalidad & vbNewLine
                     ' "{0,-64}" left-aligns and pads to 64 characters but does not cut longer
                     ' values, so a long file name pushes the following columns right.
                     PalabraClave = PalabraClave & String.Format("{0,-64}", "Archivo") & String.Format("{0,-20}", "Amenaza") & vbNewLine
@@ -213,7 +213,7 @@ Public Class MetadatosCPR
                         ' Temporalidades is indexed by hazard first, then period. A hazard is
                         ' listed under a period only if it is flagged for that period and is
                         ' Active.
-                        If cpr.Temporalidades(na)(nRegioneal) And cpr.Peligro(na).Active Then
+                        If cpr.Temporalidades(na)(nTemporalidad) And cpr.Peligro(na).Active Then
                             PalabraClave = PalabraClave & String.Format("{0,-64}", Path.GetFileName(cpr.Peligro(na).FileName)) _
                                               & String.Format("{0,-20}", cpr.Peligro(na).HazardType) & vbNewLine
                         End If
