@@ -582,7 +582,6 @@ Imports WELTEZO.Geometry.Grid.MallaGrid
                 ' Interpola en función de la cercanía a cada punto
                 ZValue = z1 * x3 + z2 * x4 + z3 * x5 + z4 * y5
         End Select
-        ZValue = CType(ZValue, Double)
         Return ZValue
 
     End Function

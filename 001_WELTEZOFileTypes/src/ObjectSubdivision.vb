@@ -106,7 +106,7 @@ Partial Public Class ObjectSubdivision
                 ' This part is for reporting errors 
                 PrintLine(Ifile, "Error subdividiendo polígono")
                 For i = 1 To Knots.Count
-                  PrintLine(Ifile, CStr(Knots(i - 1).ToString))
+                  PrintLine(Ifile, Knots(i - 1).ToString)
                 Next i
                 PrintLine(Ifile, "Poligono sin KN")
                 For I = 1 To Poly.Nver

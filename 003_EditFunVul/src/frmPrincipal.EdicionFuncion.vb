@@ -97,7 +97,7 @@ Partial Public Class frmPrincipal
             End If
 
             'Comparación del Tipo de unidad
-            If CInt(ArrUndos(PosUndos).TipoUnd) <> CInt(cbUniInten.SelectedIndex) Then
+            If CInt(ArrUndos(PosUndos).TipoUnd) <> cbUniInten.SelectedIndex Then
 
                 Cambios(2) = True
                 StrCambios = StrCambios & ".Tipo unidades "
@@ -116,7 +116,7 @@ Partial Public Class frmPrincipal
             End If
 
             'Comparación del Método de calculo
-            If CInt(TmpFun.Metodo) <> CInt(cbTipoCalc.SelectedIndex) Then
+            If CInt(TmpFun.Metodo) <> cbTipoCalc.SelectedIndex Then
 
                 Cambios(3) = True
                 StrCambios = StrCambios & ".Metodo de calculo "

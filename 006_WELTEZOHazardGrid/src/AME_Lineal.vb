@@ -98,11 +98,11 @@ Public Class AMELineal
 
 
         'Numbers
-        bw.Write(CInt(CType(mvarNumIntensities, Int32)))
+        bw.Write(mvarNumIntensities)
         ' When first written this is 0. Close writes it again with the count reached through
         ' AddScenario.
-        bw.Write(CInt(CType(mvarNumScenarios, Int32)))
-        bw.Write(CInt(CType(mvarNumMoments, Int32)))
+        bw.Write(mvarNumScenarios)
+        bw.Write(mvarNumMoments)
 
     End Sub
 
@@ -631,9 +631,9 @@ Partial Public Class AMENormal
         bw.Write(CInt(Me.mvarRandomType))
 
         'Numbers
-        bw.Write(CInt(Me.mvarNumIntensities))
-        bw.Write(CInt(CType(mvarNumScenarios, Int32)))
-        bw.Write(CInt(Me.mvarNumMoments))
+        bw.Write(Me.mvarNumIntensities)
+        bw.Write(mvarNumScenarios)
+        bw.Write(Me.mvarNumMoments)
 
     End Sub
     Public Sub ReadHead(ByVal br As System.IO.BinaryReader)

@@ -527,8 +527,8 @@ Faltan_Grids:
         For i = 1 To Region.Npolate
             Escritor.Write(Region.PolAte(i).Nver)
             For j = 1 To Region.PolAte(i).Nver
-                Escritor.Write(CDbl(Region.PolAte(i).Vertice(j).x))
-                Escritor.Write(CDbl(Region.PolAte(i).Vertice(j).y))
+                Escritor.Write(Region.PolAte(i).Vertice(j).x)
+                Escritor.Write(Region.PolAte(i).Vertice(j).y)
             Next j
             Escritor.Write(CInt(Region.Imo(i)))
         Next i

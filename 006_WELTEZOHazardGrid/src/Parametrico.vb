@@ -565,7 +565,7 @@ Public Class DatosExtraParametrico
     Private Sub WritePeriodos(ByVal bw As BinaryWriter)
         Dim i As Integer
         For i = 1 To UBound(mvarPeriodo)
-            bw.Write(CDbl(mvarPeriodo(i)))
+            bw.Write(mvarPeriodo(i))
         Next i
 
     End Sub

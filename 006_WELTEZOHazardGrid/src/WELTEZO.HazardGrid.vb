@@ -281,11 +281,11 @@ Public Class SismoParametrico
             bw.Write(Me(i))
             For j As Integer = 1 To Me(i)
 
-                ' CDbl keeps each coordinate at 8 bytes, matching the count above. z is not
+                ' Each coordinate is a Double of 8 bytes, matching the count above. z is not
                 ' written.
-                bw.Write(CDbl(mvarPolate(i).Vertice(j).x))
+                bw.Write(mvarPolate(i).Vertice(j).x)
 
-                bw.Write(CDbl(mvarPolate(i).Vertice(j).y))
+                bw.Write(mvarPolate(i).Vertice(j).y)
 
 
             Next

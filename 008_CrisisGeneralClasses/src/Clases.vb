@@ -293,7 +293,7 @@ Imports WELTEZO.RandomFunctions
                 mvarRrup_K1 = Value
             End Set
             Get
-                Rrup_K1 = CDbl(mvarRrup_K1)
+                Rrup_K1 = mvarRrup_K1
             End Get
         End Property
 
@@ -308,7 +308,7 @@ Imports WELTEZO.RandomFunctions
                 mvarRrup_K2 = Value
             End Set
             Get
-                Rrup_K2 = CDbl(mvarRrup_K2)
+                Rrup_K2 = mvarRrup_K2
             End Get
         End Property
 
