@@ -182,7 +182,7 @@ Partial Public Class ClaseProyectoCapra
         Close()
         Dim i As Integer
         For i = 1 To Me.NumAmenazas
-            DirectCast(Peligro(i), IAMEParticular).Close()
+            Peligro(i).Close()
         Next
         ReDim Peligro(0)
         For i = 1 To Me.NumVulnera
@@ -741,7 +741,7 @@ Partial Public Class ClaseProyectoCapra
                 Dim Leyovul As Boolean = True
                 Dim Ame1 As IAME = Nothing
                 Try : Ame1 = AMEFactory.getAME(Ame(i)) : Catch ex As InvalidCastException : End Try
-                If Ame1 Is Nothing OrElse Not DirectCast(Ame1, IAMEParticular).OpenRead(Ame(i)) Then
+                If Ame1 Is Nothing OrElse Not Ame1.OpenRead(Ame(i)) Then
                     Leyovul = False
                     AddErrorUU("Error al abrir el archivo de amenaza " & Ame(i), Result)
                 End If

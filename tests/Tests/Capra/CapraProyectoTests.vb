@@ -131,7 +131,7 @@ Public Class CapraProyectoTests
         cpr.SetNombrePoligonoReductor(mapa & ".shp")
         Dim archivo = Path.Combine(dir, "proyecto.txt")
         cpr.SaveData(archivo)
-        DirectCast(cpr.Peligro(1), IAMEParticular).Close()
+        cpr.Peligro(1).Close()
 
         Dim leido As New ClaseProyectoCapra
         Assert.Equal({""}, leido.Lee(archivo))
@@ -145,7 +145,7 @@ Public Class CapraProyectoTests
         Dim otra = Path.Combine(dir, "otra.txt")
         leido.SaveData(otra)
         Assert.Equal(File.ReadAllText(archivo), File.ReadAllText(otra))
-        DirectCast(leido.Peligro(1), IAMEParticular).Close()
+        leido.Peligro(1).Close()
         Directory.Delete(dir, True)
     End Sub
 
