@@ -704,17 +704,17 @@ Imports WELTEZO.FileTypes.Enumeraciones
         ' The shape type from the file header picks the reader. Types 3, 5, 23 and 25 share one
         ' reader, and 13 and 15 share another.
         Select Case HeaderSHP.ShapeType
-            Case 1
+            Case TiposShape.Point
                 mvarRecordSHP.LeePoint(fsSHP)
-            Case 3, 5, 23, 25
+            Case TiposShape.PolyLine, TiposShape.Polygon, TiposShape.PolyLineM, TiposShape.PolygonM
                 mvarRecordSHP.LeePolygonPolyLine(fsSHP)
-            Case 8
+            Case TiposShape.MultiPoint
                 mvarRecordSHP.LeeMultiPoint(fsSHP)
-            Case 11
+            Case TiposShape.PointZ
                 mvarRecordSHP.LeePointZ(fsSHP)
-            Case 13, 15 'PolylineZ, PolygonZ
+            Case TiposShape.PolyLineZ, TiposShape.PolygonZ
                 mvarRecordSHP.LeePolygonPolylineZ(fsSHP)
-            Case 18
+            Case TiposShape.MultiPointZ
                 mvarRecordSHP.LeeMultiPointZ(fsSHP)
             ' For any other shape type, RecordSHP becomes Nothing.
             Case Else
@@ -863,7 +863,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
         Dim s As Boolean = False
         ' Only types 5, 15 and 25 give an area; every other type returns 0.
         Select Case Me.ShapeType
-            Case 5, 25, 15
+            Case TiposShape.Polygon, TiposShape.PolygonM, TiposShape.PolygonZ
                 s = True
         End Select
 
@@ -1101,7 +1101,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
 
 
         Select Case HeaderSHP.ShapeType
-            Case 5, 15, 25
+            Case TiposShape.Polygon, TiposShape.PolygonZ, TiposShape.PolygonM
                 TIPO = 1
         End Select
 
@@ -1208,7 +1208,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
         Dim TIPO As Integer
 
         Select Case HeaderSHP.ShapeType
-            Case 5, 15, 25
+            Case TiposShape.Polygon, TiposShape.PolygonZ, TiposShape.PolygonM
                 TIPO = 1
         End Select
 
@@ -1254,13 +1254,13 @@ Imports WELTEZO.FileTypes.Enumeraciones
         ' Static locals in an instance method keep their values per Shape object between
         ' calls. Opening another file with the same object does not reset them.
         Static CurrentSPRecord As Integer
-        Static RecOrdSHP As New ShapeRecord(5)
+        Static RecOrdSHP As New ShapeRecord(TiposShape.Polygon)
         Static RecOrdDBF As New DBFRecord(True, Me.NumCampos)
         Dim i As Integer
         Dim j As Integer, k As Integer
         Dim TIPO As Boolean = False
         Select Case Me.HeaderSHP.ShapeType
-            Case 5, 25, 15
+            Case TiposShape.Polygon, TiposShape.PolygonM, TiposShape.PolygonZ
                 TIPO = True
         End Select
 
@@ -1410,7 +1410,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
             Me.FileCode = 0
             Me.FileLength = 0
             Me.Version = 0
-            Me.ShapeType = 0
+            Me.ShapeType = TiposShape.NullShape
             Me.Box.Clear()
             Me.Zmin = 0.0#
             Me.Zmax = 0.0#
@@ -1614,7 +1614,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
 
         Dim respuesta As New ArrayList
         Select Case Me.ShapeType
-            Case 1, 3, 5, 21, 23, 25
+            Case TiposShape.Point, TiposShape.PolyLine, TiposShape.Polygon, TiposShape.PointM, TiposShape.PolyLineM, TiposShape.PolygonM
             Case Else
                 respuesta.Add("El archivo shape no es del tipo adecuado")
                 Return respuesta
@@ -1743,7 +1743,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
                                     ByVal Nx As Short, ByVal Ny As Short) As ArrayList
         Dim respuesta As New ArrayList
         Select Case Me.ShapeType
-            Case 1, 3, 5, 21, 23, 25
+            Case TiposShape.Point, TiposShape.PolyLine, TiposShape.Polygon, TiposShape.PointM, TiposShape.PolyLineM, TiposShape.PolygonM
             Case Else
                 respuesta.Add("El archivo shape no es del tipo adecuado")
                 Return respuesta
@@ -1961,7 +1961,7 @@ Imports WELTEZO.FileTypes.Enumeraciones
         Dim DejaX As Double, DejaY As Double
 
         ' Only shape type 1 is accepted.
-        If Me.ShapeType <> 1 Then
+        If Me.ShapeType <> TiposShape.Point Then
             Return Nothing
         End If
 

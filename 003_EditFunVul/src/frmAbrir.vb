@@ -290,7 +290,7 @@ Public Class frmAbrir
     Handles Me.KeyPress
 
         ' 27 is the Escape key.
-        If Asc(e.KeyChar) = 27 Then
+        If Asc(e.KeyChar) = Keys.Escape Then
 
             CerrarVentana()
 

@@ -101,7 +101,7 @@ Public Class frmAyuda
     End Sub
 
     Private Sub frmAyuda_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        If Asc(e.KeyChar) = 27 Then
+        If Asc(e.KeyChar) = Keys.Escape Then
             CerrarVentana()
         End If
     End Sub

@@ -131,7 +131,7 @@ Salir:
 
     Private Sub frmGuardar_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' Character 27 is Escape.
-        If Asc(e.KeyChar) = 27 Then
+        If Asc(e.KeyChar) = Keys.Escape Then
             CerrarVentana()
         End If
     End Sub

@@ -35,7 +35,7 @@ Public Class frmNuevo
     End Sub
     Private Sub frmAbrir_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
         ' Character code 27 is Escape.
-        If Asc(e.KeyChar) = 27 Then CerrarVentana()
+        If Asc(e.KeyChar) = Keys.Escape Then CerrarVentana()
     End Sub
     Private Sub frmNuevo_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 

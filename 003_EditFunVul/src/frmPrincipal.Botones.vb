@@ -163,8 +163,8 @@ Partial Class frmPrincipal
             FunVuls(CurvaEdit).Cambios = btGuardarFun.Enabled
         End If
 
-        ' The point-editing and Bezier buttons appear only for calculation type index 6.
-        btPegarPorPuntos.Visible = cbTipoCalc.SelectedIndex = 6
+        ' The point-editing and Bezier buttons appear only for the method By_points.
+        btPegarPorPuntos.Visible = cbTipoCalc.SelectedIndex = TipoMetodoVul.By_points
         btAjustaBezier.Visible = btPegarPorPuntos.Visible
         btPunEditMDR.Visible = btPegarPorPuntos.Visible
         btPunEditSTD.Visible = btPegarPorPuntos.Visible

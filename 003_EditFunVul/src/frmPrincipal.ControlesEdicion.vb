@@ -91,9 +91,9 @@ Partial Public Class frmPrincipal
 
     If rbVulnerFis.Checked Then TmpParam = ArrUndos(PosUndos).Fisica Else TmpParam = ArrUndos(PosUndos).Humana
 
-    ' Method 6 uses the point grid. Every other method above 0 uses slider and number pairs. Index
-    ' 0 shows neither.
-    If cbTipoCalc.SelectedIndex > 0 And cbTipoCalc.SelectedIndex <> 6 Then
+    ' By_points uses the point grid. Every other method above Empty uses slider and number pairs.
+    ' Empty shows neither.
+    If cbTipoCalc.SelectedIndex > WELTEZO.Capra.TipoMetodoVul.Empty And cbTipoCalc.SelectedIndex <> WELTEZO.Capra.TipoMetodoVul.By_points Then
       dgvPuntosMan.Visible = False
       dgvPuntosMan.RowCount = 1
 
@@ -187,7 +187,7 @@ Partial Public Class frmPrincipal
       pnConModi_Resize(Nothing, Nothing)
       pnConModi.Visible = True
 
-    ElseIf cbTipoCalc.SelectedIndex = 6 Then 'Particular Points
+    ElseIf cbTipoCalc.SelectedIndex = WELTEZO.Capra.TipoMetodoVul.By_points Then 'Particular Points
       dgvPuntosMan.Top = pnConModi.Top
       dgvPuntosMan.Left = pnConModi.Left
       dgvPuntosMan.Width = pnConModi.Width

@@ -31,7 +31,7 @@ Partial Public Class frmPrincipal
         '************************************************************
         StrCambios = ""
         'Método de cálculo
-        If cbTipoCalc.SelectedIndex = 0 Then
+        If cbTipoCalc.SelectedIndex = WELTEZO.Capra.TipoMetodoVul.Empty Then
             ' Every failed check is appended, so the user sees all problems in one message. Entry
             ' 0 of the method list is not accepted.
             StrCambios = StrCambios & vbNewLine & My.Resources.MultIdioma.String65
@@ -52,7 +52,7 @@ Partial Public Class frmPrincipal
         End If
 
         'Unidades de intensidad
-        If cbUniInten.SelectedIndex = 0 Then
+        If cbUniInten.SelectedIndex = WELTEZO.Capra.TipoUnidad.Empty Then
             StrCambios = StrCambios & vbNewLine & My.Resources.MultIdioma.String68
 
         End If
@@ -519,7 +519,7 @@ GoManual:               For i = 0 To TmpPg.Parameters.Count - 1
             'PRESENTA EN PANTALLA CAMBIOS
             '******************************************************************************************* '
 
-            If Cambios(3) Or cbTipoCalc.SelectedIndex = 6 Then
+            If Cambios(3) Or cbTipoCalc.SelectedIndex = WELTEZO.Capra.TipoMetodoVul.By_points Then
 
                 ' Edit controls are rebuilt when the method changed.
                 CrearControlesEdicion()

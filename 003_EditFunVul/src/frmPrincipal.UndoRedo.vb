@@ -54,8 +54,8 @@ Partial Public Class frmPrincipal
         btGuardarFun.Enabled = (ArrUndos.Length > 1)
         ' The changes flag follows whether the history holds anything beyond the original state.
         If CurvaEdit >= 0 And CurvaEdit < FunVuls.Length Then FunVuls(CurvaEdit).Cambios = btGuardarFun.Enabled
-        ' Paste, Bezier fit and point-edit buttons are shown only for calculation type index 6.
-        btPegarPorPuntos.Visible = (cbTipoCalc.SelectedIndex = 6)
+        ' Paste, Bezier fit and point-edit buttons are shown only for the method By_points.
+        btPegarPorPuntos.Visible = (cbTipoCalc.SelectedIndex = WELTEZO.Capra.TipoMetodoVul.By_points)
         btAjustaBezier.Visible = btPegarPorPuntos.Visible
         btPunEditMDR.Visible = btPegarPorPuntos.Visible
         btPunEditSTD.Visible = btPegarPorPuntos.Visible
@@ -182,7 +182,7 @@ Partial Public Class frmPrincipal
         If PosUndos >= ArrUndos.Length - 1 Then btRedo.Enabled = False : Else btRedo.Enabled = True
         btGuardarFun.Enabled = (ArrUndos.Length > 1)
         If CurvaEdit >= 0 And CurvaEdit < FunVuls.Length Then FunVuls(CurvaEdit).Cambios = btGuardarFun.Enabled
-        btPegarPorPuntos.Visible = (cbTipoCalc.SelectedIndex = 6)
+        btPegarPorPuntos.Visible = (cbTipoCalc.SelectedIndex = WELTEZO.Capra.TipoMetodoVul.By_points)
         btAjustaBezier.Visible = btPegarPorPuntos.Visible
         btPunEditMDR.Visible = btPegarPorPuntos.Visible
         btPunEditSTD.Visible = btPegarPorPuntos.Visible
@@ -286,9 +286,9 @@ Partial Public Class frmPrincipal
 
     Private Sub tHelp_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tHelp.Tick
 
-        ' 112 is the Win32 virtual-key code for F1; any non-zero state opens the help window from
-        ' this timer.
-        Dim Aux As Short = GetAsyncKeyState(112)
+        ' Keys.F1 is the Win32 virtual-key code of F1 (112); any non-zero state opens the help window
+        ' from this timer.
+        Dim Aux As Short = GetAsyncKeyState(Keys.F1)
         If Aux <> 0 Then
             btAyuda_Click(Nothing, Nothing)
         End If

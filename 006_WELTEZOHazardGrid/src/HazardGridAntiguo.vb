@@ -1180,7 +1180,7 @@ Faltan_Grids:
             'Escribir el nombre del modelo
             writer.Write(Crisis.GeneralFunctions.Text.QuitaPath(mvarAtMod(i).NombreModelo))
 
-            If mvarAtMod(i).TipoBuiltIn = 0 Then mvarAtMod(i).WriteTablaBinaria(writer)
+            If mvarAtMod(i).TipoBuiltIn = TipoModeloBuiltIn.Tabla Then mvarAtMod(i).WriteTablaBinaria(writer)
         Next i
 
     End Sub

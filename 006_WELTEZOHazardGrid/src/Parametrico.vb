@@ -46,7 +46,7 @@ Public Class EscenarioParametrico
         mvarFoco = New ParamJB
         mvarOrigen = New PointType
         mvarMagnitud = 0
-        mvarTipoFuente = 2
+        mvarTipoFuente = TipoSource.Punto
         mvarK1 = 0
         mvarK2 = 0
         Atenua = newExtraData

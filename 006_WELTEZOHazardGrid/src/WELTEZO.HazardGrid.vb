@@ -18,7 +18,7 @@ Public Class SismoParametrico
     Dim mvarFoco As New Clases.ParamJB
     Dim mvarOrigen As New PointType
     Dim mvarMagnitud As Double = 0
-    Dim mvarTipoFuente As TipoSource = CType(2, TipoSource)
+    Dim mvarTipoFuente As TipoSource = TipoSource.Punto
     Dim mvarK1 As Double = 0
     Dim mvarK2 As Double = 0
     Dim mvarImo() As Integer

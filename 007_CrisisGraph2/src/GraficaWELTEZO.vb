@@ -259,7 +259,7 @@ Public Sub DibujaShape(ByVal Sh As Shape, ByVal pluma As Pen)
 
     g1 = System.Drawing.Graphics.FromImage(BM) 'Hacemos el dibujo en bitmap
     Select Case Sh.ShapeType
-        Case 3, 5, 13, 15 'Líneas
+        Case TiposShape.PolyLine, TiposShape.Polygon, TiposShape.PolyLineZ, TiposShape.PolygonZ 'Líneas
             For i As Integer = 1 To Sh.NumRecords
                 Sh.LeeRecordSHP(i) 'i = RecNumber
                 For iPart As Integer = 1 To Sh.RecordSHP.NumParts
@@ -287,7 +287,7 @@ Public Sub DibujaShape(ByVal Sh As Shape, ByVal pluma As Pen)
                     RaiseEvent Refresca()
                 End If
             Next i
-        Case 1 'Puntos
+        Case TiposShape.Point 'Puntos
             For i As Integer = 1 To Sh.NumRecords
                 Sh.LeeRecordSHP(i) 'i = recnumber
                 p1 = Sh.RecordSHP.GetPoint(1, 0)

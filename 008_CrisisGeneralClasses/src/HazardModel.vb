@@ -797,7 +797,7 @@ Public Class HazardModel
         shp = New Shape
 
         Try
-            shp.OpenCreate(nombr, 15, campo)
+            shp.OpenCreate(nombr, shptype.PolygonZ, campo)
             For IR = 1 To Me.Nreg
                 ' Only selected area sources are written. Line and point sources are skipped.
                 If Me.Reg(IR).Seleccionada Then

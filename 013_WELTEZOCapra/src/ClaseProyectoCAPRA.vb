@@ -851,7 +851,7 @@ Partial Public Class ClaseProyectoCapra
         End If
         '----------- Tipo geométrico
         Select Case Exposicion.ShapeType
-            Case 1, 3, 5, 11, 13, 15 '---- Punto, polilínea y polígono, también con coordenada Z
+            Case TiposShape.Point, TiposShape.PolyLine, TiposShape.Polygon, TiposShape.PointZ, TiposShape.PolyLineZ, TiposShape.PolygonZ '---- Punto, polilínea y polígono, también con coordenada Z
             Case Else
                 Ret.Add("El archivo de exposición " & archivoExposicion & " no es del tipo punto, polilínea o polígono")
         End Select

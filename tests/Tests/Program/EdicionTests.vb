@@ -12,7 +12,7 @@ Public Class EdicionTests
     ' A function as an opened file holds it: both curves computed by CalcVul, 10 points up to 1 g of PGA.
     Private Shared Function Funcion(Nombre As String, Optional Metodo As TipoMetodoVul = TipoMetodoVul.Vulnerability_1) As VulnerabilityItem
         Dim F As New VulnerabilityItem With {.FileName = Nombre, .Description = "Prueba " & Nombre}
-        F.HazardType = CType(1, WELTEZO.HazardGrid.TipoAmenaza)
+        F.HazardType = WELTEZO.HazardGrid.TipoAmenaza.Sismo
         F.MetaData.IntensityType = TipoIntensidad.Peak_ground_acceleration_PGA
         F.MetaData.IntensityUnits = TipoUnidad.Acceleration_of_Gravity
         F.MetaData.Creator = "Autor"
@@ -28,7 +28,7 @@ Public Class EdicionTests
     Private Shared Sub Editar(ParamArray Funciones() As VulnerabilityItem)
         Programa.Ui(Sub()
                         modPrinc.CurvaEdit = -1
-                        modPrinc.TimoAmenaza = CType(1, WELTEZO.HazardGrid.TipoAmenaza)
+                        modPrinc.TimoAmenaza = WELTEZO.HazardGrid.TipoAmenaza.Sismo
                         modPrinc.FunVuls = Funciones.Select(Function(F) New modPrinc.FunVUL With {.Funcion = F, .Origen = ORIGEN.Virgen,
                             .VistaPrevia = {VistaPreviaVuls(F, True, P.pbCurva.Width, P.pbCurva.Height), VistaPreviaVuls(F, False, P.pbCurva.Width, P.pbCurva.Height)}}).ToArray()
                         modPrinc.IndCurva = 0
