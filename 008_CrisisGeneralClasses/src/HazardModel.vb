@@ -175,8 +175,8 @@ Public Class HazardModel
     End Sub
 
     ''' <summary>
-    ''' Unlike AddRegion, this stores the passed reference itself. Changing newAttmod later also
-    ''' changes the stored model.
+    ''' ModeloAtenuacion is a Structure, so this stores a copy of newAttmod. Its arrays are
+    ''' shared with the copy until Initialize gives newAttmod new ones.
     ''' </summary>
     Public Sub AddAttMod(ByVal newAttmod As ModeloAtenuacion)
         Dim I As Integer
@@ -674,7 +674,8 @@ Public Class HazardModel
             End If
             If Me.Reg(ir).Model = TipoProceso.Poisson Then
                 ' The magnitudes passed here are the extremes found so far, not the final
-                ' ones. The result therefore depends on source order.
+                ' ones. SacaConcentracionesMu takes them by value and builds the
+                ' concentrations without them, so source order does not change the result.
                 Me.Reg(ir).SacaConcentracionesMu(ma, mi)
                 Me.Reg(ir).SacaConcentracionesBeta()
             End If
