@@ -1212,8 +1212,7 @@ Public Class ModGRN
     End Function
 
     Private Function GetIndiceLinealIJ(ISeccion As Integer, JPunto As Integer, NumPorSeccion As Integer) As Integer
-        Dim Indice As Integer = (ISeccion - 1) * NumPorSeccion + JPunto
-        Return Indice
+        Return (ISeccion - 1) * NumPorSeccion + JPunto
     End Function
 
     ''' <summary>

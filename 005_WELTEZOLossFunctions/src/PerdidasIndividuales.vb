@@ -510,8 +510,7 @@ Public Class PerdidaIndividual
                 lBeta = Sqrt(lBeta) * ValorExpuesto * Ret
                 ' The result keeps P(X <= R1) as its no-payment probability and P(X >= R2) = 1 -
                 ' vaux1 as its full-layer probability.
-                Dim lxx As New PerdidaIndividual(lIgnoralEsperanza, lBeta, lEApP, P0L, 1 - vaux1)
-                Return lxx
+                Return New PerdidaIndividual(lIgnoralEsperanza, lBeta, lEApP, P0L, 1 - vaux1)
             End If
         End If
 
@@ -852,8 +851,7 @@ Public Class PerdidaIndividual
             aux1 = CabEq.PBrutaCritica
             ' Result P0: the probability of not exceeding PBrutaCritica.
             aux3 = (1 - ProbExcedencia(aux1))
-            Dim Pal1 As New PerdidaIndividual(aux2, Sqrt(aux6), aux5, aux3, aux7)
-            Return Pal1
+            Return New PerdidaIndividual(aux2, Sqrt(aux6), aux5, aux3, aux7)
 
             'Hay un problema muy gordo
             'cuando se corre un solo pca, se sabe que una nota sube si su prob de excedencia aumenta, y

@@ -106,8 +106,7 @@ Public Class ResultadosEscenario
             Dim tot As Double = mvarPerdida.Total.Esperanza * mvarFrecuencia
             Dim ret As Double = mvarPerdida.Retenida.Esperanza * mvarFrecuencia
             Dim hum As Double = mvarPerdida.Humana.Esperanza * mvarFrecuencia
-            Dim cPrima As New PrimaMultiple(tot, ret, hum)
-            Return cPrima
+            Return New PrimaMultiple(tot, ret, hum)
         End Get
     End Property
 

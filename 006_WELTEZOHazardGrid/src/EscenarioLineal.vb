@@ -466,8 +466,7 @@ Public Class EscenarioLineal
 		' Name and frequency, the header, then 8-byte doubles for X, Y and one value per intensity
 		' and moment at each point. Example: 100 points, 2 intensities and 3 moments give
 		' 8*100*(2+6) = 6400 bytes after the header.
-		Dim lengthGrid As Long = length1 + ModGRN.Surfer6HeaderLength() + 8 * enc.Nx * (2 + NumIntensities * NumMoments)
-		Return lengthGrid
+		Return length1 + ModGRN.Surfer6HeaderLength() + 8 * enc.Nx * (2 + NumIntensities * NumMoments)
 	End Function
 
 	Public Shared Function Nx() As Short

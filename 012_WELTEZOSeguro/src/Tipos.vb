@@ -690,8 +690,7 @@ Public Class DatosSeguro
                     End If
                     Return ValorR
                 Case TiposPoliza.Agrupadas
-                    Dim Asegurable As Double = ValorAsegurable
-                    Return Asegurable * mvarRetencionPoliza
+                    Return ValorAsegurable * mvarRetencionPoliza
                 Case TiposPoliza.SemiAgrupadas
                     ' Same four rubros as ValorAsegurable, without Combinado.
                     Dim tmp As Double = SeguroEdificio.ValorIndemnizableRetencion + _

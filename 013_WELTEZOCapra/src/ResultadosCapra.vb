@@ -250,8 +250,7 @@ Public Class ResultadosCapra
                 Dim dr As Double = Math.Log(Ordenadas(i + 1) / Ordenadas(i))
                 Dim dln_val As Double = Math.Log(Abcisas(i + 1) / Abcisas(i))
                 Dim ka As Double = -dr / dln_val
-                Dim Var As Double = Abcisas(i) * (Ordenadas(i) / tasaObjetivo) ^ (1 / ka)
-                Return Var
+                Return Abcisas(i) * (Ordenadas(i) / tasaObjetivo) ^ (1 / ka)
             End If
         Next
 
