@@ -361,7 +361,7 @@ Public Class MetaDatosCAPRA
     Public Shared Function StringToDate(ByVal nuestraFecha As String) As Date
         Dim resultado As Boolean
         Dim fecha As Date
-        resultado = Date.TryParseExact(nuestraFecha, "dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, fecha) OrElse Date.TryParse(nuestraFecha, fecha)
+        resultado = Date.TryParseExact(nuestraFecha, "dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, fecha) OrElse Date.TryParse(nuestraFecha, fecha)
         If resultado Then
             Return fecha
         Else
@@ -373,7 +373,7 @@ Public Class MetaDatosCAPRA
     ''' Función que devuelve la fecha con el formato adecuado para copiar 
     ''' </summary>
     Function DateToString() As String
-        DateToString = Format(CreationDateNew, "dd/MM/yyyy hh:mm:ss tt")
+        DateToString = CreationDateNew.ToString("dd/MM/yyyy hh:mm:ss tt", Globalization.CultureInfo.InvariantCulture)
     End Function
 
     Default Public Property Intensidades(ByVal index As Integer) As MDIntensidades
@@ -386,9 +386,11 @@ Public Class MetaDatosCAPRA
             End If
         End Get
         Set(ByVal value As MDIntensidades)
-            If index < 0 Then
+            If index <= 0 Then
             ElseIf index > mvarIntensidades.Length Then
                 ReDim Preserve mvarIntensidades(index - 1)
+                mvarIntensidades(index - 1).IgualaCon(value)
+            Else
                 mvarIntensidades(index - 1).IgualaCon(value)
             End If
         End Set

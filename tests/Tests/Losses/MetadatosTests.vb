@@ -26,12 +26,23 @@ Public Class MetadatosTests
     <Fact>
     Public Sub Binary_RoundTrip_And_Old_Format()
         Dim md = Ejemplo()
+        ' An intensity set through the default property replaces the one at its index.
+        md(2) = New MDIntensidades With {.Descripcion = "Sa(0.5)", .Unidades = "cm/s2", .id = 1}
+        ' Written where the afternoon reads "p. m." and read where it reads "PM".
+        Dim Cultura = Threading.Thread.CurrentThread.CurrentCulture
         Dim ms As New MemoryStream()
-        Assert.True(md.escribirBinario(New BinaryWriter(ms)))
-        ms.Position = 0
         Dim leido As New MetaDatosCAPRA()
-        Assert.True(leido.leerBinario(New BinaryReader(ms)))
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+            Assert.True(md.escribirBinario(New BinaryWriter(ms)))
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+            ms.Position = 0
+            Assert.True(leido.leerBinario(New BinaryReader(ms)))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
         Iguales(md, leido)
+        Assert.Equal("Sa(0.5)|cm/s2", leido(2).Descripcion & "|" & leido(2).Unidades)
         Assert.Equal(ms.Length, leido.LongitudEnBytes)
         ' Old layout: no version tag, no intensities; it reads as one "Undefined" intensity.
         md.NumInt = 0
