@@ -503,6 +503,16 @@ Imports System.Net
                   Suma += PFrom.DistGeo(PTo)
                Next
             Next
+         Case TiposShape.Polygon, TiposShape.PolygonM, TiposShape.PolygonZ
+            ' In the units of the coordinates. Outer rings run clockwise and count positive,
+            ' and holes run the other way and are taken off.
+            For Parte = 1 To NumParts
+               For J = 1 To Me.NumPointsOfPart(Parte) - 1
+                  PFrom = Me.GetPoint(J, Parte)
+                  PTo = Me.GetPoint(J + 1, Parte)
+                  Suma += (PTo.x - PFrom.x) * (PTo.y + PFrom.y) / 2
+               Next
+            Next
          Case TiposShape.Punto, TiposShape.PointZ
             Suma = 1
          Case Else

@@ -32,6 +32,7 @@ Public Class ShapeTests
         sh.LeeRecord(2)
         Assert.Equal(5, sh.RecordSHP.NumPointsOfPart(1))
         Assert.Equal(4.0, sh.RecordSHP.GetPoint(3, 1).x)
+        Assert.Equal(4.0, sh.RecordSHP.Area(), 9)
         Assert.Equal("B", Trim(CStr(sh.GetCurrentValueOfField("NOMBRE"))))
         Assert.Equal(7.25, CDbl(sh.GetCurrentValueOfField("VAL")))
         Dim b As BoundingBox = sh.Bounds()
