@@ -432,7 +432,7 @@ Public Class PerdidaIndividual
             ObtenerAyBdeBeta(mvarEsperanza / mvarExpuesto, mvarSigma / mvarExpuesto, EsperanzaP, SigmaP)
             ' After this call, EsperanzaP and SigmaP hold the alpha and beta of the fitted beta,
             ' not a mean and a deviation. Every later formula reads them that way.
-            If EsperanzaP <= 0 Or SigmaP <= 0 Then Beep()
+            If EsperanzaP <= 0 Or SigmaP <= 0 Then Throw New Exception("No se puede ajustar una beta a la esperanza y la desviación relativas")
 
             'Hay montos máximos conocidos, a saber los pcas el asegurable y Los PCPS (por ello no se usa generalerror en tales casos), por ello
             'Como los CDS tienen montos mínimos reales conocidos que además son CONDICIONES FUERTES DE SEGURO, entonces

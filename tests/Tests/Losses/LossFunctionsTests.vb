@@ -139,6 +139,13 @@ Public Class LossFunctionsTests
     End Sub
 
     <Fact>
+    Public Sub BrutaANeta_Refuses_A_Mean_And_Sigma_That_No_Beta_Has()
+        ' Mean 30 and sigma 60 on 100: the sigma is above Sqrt(0.3 * 0.7) of the exposure.
+        Dim ex = Assert.Throws(Of Exception)(Function() New PerdidaIndividual(30, 60, 100, 0, 0).BrutaANeta(New CondicionesDeSeguro(100, 60, 10, 0, 100, False)))
+        Assert.Contains("beta", ex.Message)
+    End Sub
+
+    <Fact>
     Public Sub NuaBeta_Limit_Above_Every_Exposure()
         Dim am = Amenaza({0.01, 0.1}, {60, 20}, {35, 15})
         ' No loss exceeds the exposure of 100, so the rate at the limit of 200 is 0.
