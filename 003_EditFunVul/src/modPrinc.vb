@@ -51,7 +51,7 @@ Module modPrinc
                     Case "DESLIZAMIENTO" : Palabra2 = "Landslide"
                     Case "MAREADETORMENTA" : Palabra2 = "StormSurge"
                     Case "LLUVIANOHURACANADA" : Palabra2 = "RainNothurricanes"
-                    Case "LLUVIAHURACANADA" : Palabra2 = "RainNothurricanes"
+                    Case "LLUVIAHURACANADA" : Palabra2 = "RainHurricanes"
                     Case "VOLCÁNCENIZAS" : Palabra2 = "Volcano Ashes"
                     Case "TSUNAMI" : Palabra2 = "Tsunami"
                     Case "DESLIZAMIENTOSISMO" : Palabra2 = "LandslideSeismic"

@@ -81,6 +81,19 @@ Public Class IdiomaTests
     End Sub
 
     <Fact>
+    Public Sub In_English_Each_Hazard_Type_Has_Its_Own_Name()
+        Dim Antes = GetSetting("CAPRASIG", "CAPRAVul", "LENGUAJE", "")
+        Try
+            SaveSetting("CAPRASIG", "CAPRAVul", "LENGUAJE", "en-US")
+            Dim Nombres = [Enum].GetNames(GetType(WELTEZO.HazardGrid.TipoAmenaza)).Select(Function(n) modPrinc.Traducir(n)).ToList()
+            Assert.Equal("Seismic", Nombres(1))
+            Assert.Equal(Nombres.Count, Nombres.Distinct().Count())
+        Finally
+            If Antes = "" Then DeleteSetting("CAPRASIG", "CAPRAVul", "LENGUAJE") Else SaveSetting("CAPRASIG", "CAPRAVul", "LENGUAJE", Antes)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub In_English_The_Search_Button_Starts_The_Server_Search()
         Dim P = Programa.Principal
         ConexionTests.Filas()
