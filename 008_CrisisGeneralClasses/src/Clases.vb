@@ -2513,6 +2513,8 @@ SeAcabo:
                 Dum = New DatoCiudad(mipunto, "", "")
 
                 Me.AddSitio(Dum)
+                ' A full list has refused the site, with its message, so reading stops here.
+                If NumerodeSitios < iRecord Then Exit For
 
                 If indCity = 0 And indState = 0 Then
                     State = "State 1"

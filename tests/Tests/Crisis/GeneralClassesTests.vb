@@ -185,4 +185,38 @@ Public Class GeneralClassesTests
         Assert.Equal(-99.66, l.Sitio(2).Posicion.x, 9)
         Assert.Equal(19.29, l.Sitio(2).Posicion.y, 9)
     End Sub
+
+    <Fact>
+    Public Sub Lista_Reads_A_Point_Shapefile_Up_To_Its_Cap()
+        Dim b As String = Path.Combine(AttenuationTests.Carpeta(), "sitios")
+        Dim sh As New Shape()
+        sh.OpenCreate(b, TiposShape.Punto, New Collections.ArrayList From {New DBFFieldDescriptor("CITY", "C"c, 10, 0)})
+        For i As Integer = 1 To 3
+            Dim rec As New ShapeRecord(TiposShape.Punto)
+            rec.AddPoint(New PointType(-100 + i, 19, 0))
+            sh.AddRecord(sh.CreateDBFRecord(32, New Object() {Nothing, "C" & i}, 1), rec)
+        Next
+        sh.Close()
+        ' The list holds two sites: the third is refused with one message, and reading stops there.
+        Dim Cap As Integer = Lista.Max_Sitios, Avisos As Integer
+        Dim Responder As EventHandler = Sub(o, e)
+                                            For Each m In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Visible AndAlso x.GetType().Name = "MessageBoxForm").ToList()
+                                                Avisos += 1
+                                                m.DialogResult = DialogResult.OK
+                                            Next
+                                        End Sub
+        Dim l As New Lista
+        AddHandler Application.Idle, Responder
+        Try
+            Lista.Max_Sitios = 2
+            Assert.True(l.LeeSHP(b & ".shp"))
+        Finally
+            Lista.Max_Sitios = Cap
+            RemoveHandler Application.Idle, Responder
+        End Try
+        Assert.Equal(2, l.NumerodeSitios)
+        Assert.Equal("C2", l.Sitio(2).Ciudad)
+        Assert.Equal(-98, l.Sitio(2).Posicion.x, 9)
+        Assert.Equal(1, Avisos)
+    End Sub
 End Class
