@@ -223,9 +223,9 @@ Partial Public Class frmPrincipal
             ' through ReajustaCurva. When Cont equals CurCH, the base curve is resampled onto its own
             ' grid.
             If ParmsMET(Cont).Method = TipoMetodoVul.Interval Or ParmsMET(Cont).Method = TipoMetodoVul.By_points Or ParmsMET(Cont).Method = TipoMetodoVul.Datos_empiricos Then
-                ReDim FI.PuntInt(CInt(nudPuntosCal.Value))
-                ReDim FI.PuntMDR(CInt(nudPuntosCal.Value))
-                ReDim FI.PuntSTD(CInt(nudPuntosCal.Value))
+                ReDim FI.PuntInt(FuncV(CurCH).NumPuntos)
+                ReDim FI.PuntMDR(FuncV(CurCH).NumPuntos)
+                ReDim FI.PuntSTD(FuncV(CurCH).NumPuntos)
 
                 For PosChan = 0 To FuncV(CurCH).NumPuntos
                     FI.PuntInt(PosChan) = FuncV(CurCH).Intensity(PosChan)
