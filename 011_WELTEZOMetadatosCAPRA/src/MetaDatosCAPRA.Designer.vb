@@ -386,11 +386,8 @@ Public Class MetaDatosCAPRA
             End If
         End Get
         Set(ByVal value As MDIntensidades)
-            If index <= 0 Then
-            ElseIf index > mvarIntensidades.Length Then
-                ReDim Preserve mvarIntensidades(index - 1)
-                mvarIntensidades(index - 1).IgualaCon(value)
-            Else
+            If index > 0 Then
+                If index > mvarIntensidades.Length Then ReDim Preserve mvarIntensidades(index - 1)
                 mvarIntensidades(index - 1).IgualaCon(value)
             End If
         End Set
