@@ -262,7 +262,8 @@ Public Class ConexionTests
                                     Return True
                                 End Function)
             If Visto Then Exit For
-            Programa.Espera(100)
+            ' No Espera here: its DoEvents could take in the tutor's call, whose wait for the login form would then hold this thread.
+            Threading.Thread.Sleep(100)
         Next
         Assert.True(Visto)
     End Sub
