@@ -23,18 +23,19 @@ Public Class Programa
            End Sub)
     End Sub
     Private Shared ReadOnly Bloqueo As New Object
+    Private Shared Hilo As Thread
 
     Public Shared ReadOnly Property Principal As frmPrincipal
         Get
             SyncLock Bloqueo
                 If modPrinc.Principal Is Nothing Then
-                    Dim Hilo As New Thread(Sub() EditFunVul.My.MyProject.Application.Run(New String() {}))
+                    Hilo = New Thread(Sub() EditFunVul.My.MyProject.Application.Run(New String() {}))
                     Hilo.SetApartmentState(ApartmentState.STA)
                     Hilo.IsBackground = True
                     Hilo.Start()
                     Dim Limite = Date.Now.AddSeconds(60)
                     Do Until Date.Now > Limite OrElse (modPrinc.Principal IsNot Nothing AndAlso modPrinc.Principal.IsHandleCreated AndAlso
-                        CBool(modPrinc.Principal.Invoke(Function() modPrinc.Principal.Visible AndAlso Not Application.OpenForms.OfType(Of frmWelcome)().Any())))
+                        CBool(modPrinc.Principal.EndInvoke(modPrinc.Principal.BeginInvoke(Function() modPrinc.Principal.Visible AndAlso Not Application.OpenForms.OfType(Of frmWelcome)().Any()))))
                         Thread.Sleep(200)
                     Loop
                 End If
@@ -43,12 +44,16 @@ Public Class Programa
         End Get
     End Property
 
+    ' Not Invoke: Mono's Invoke runs the call on the calling thread whenever the form's InvokeRequired says False, as seen
+    ' early in the program's life; a pop-up first shown there belongs to the test's thread, and a later Show from the program's thread waits forever.
     Public Shared Function Ui(Of T)(f As Func(Of T)) As T
-        Return CType(Principal.Invoke(f), T)
+        If Thread.CurrentThread Is Hilo Then Return f()
+        Return CType(Principal.EndInvoke(Principal.BeginInvoke(f)), T)
     End Function
 
     Public Shared Sub Ui(a As Action)
-        Principal.Invoke(a)
+        If Thread.CurrentThread Is Hilo Then a() : Return
+        Principal.EndInvoke(Principal.BeginInvoke(a))
     End Sub
 
     ' A click as the user makes it: the control's Click and MouseClick events.
