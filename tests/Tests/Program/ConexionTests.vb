@@ -190,7 +190,7 @@ Public Class ConexionTests
         Try
             Accion()
             For i = 1 To 50
-                If File.Exists(Salida) Then Exit For
+                If File.Exists(Salida) AndAlso New FileInfo(Salida).Length > 0 Then Exit For
                 Programa.Espera(100)
             Next
         Finally
