@@ -35,7 +35,7 @@ Public Class Programa
                     Hilo.Start()
                     Dim Limite = Date.Now.AddSeconds(60)
                     Do Until Date.Now > Limite OrElse (modPrinc.Principal IsNot Nothing AndAlso modPrinc.Principal.IsHandleCreated AndAlso
-                        CBool(modPrinc.Principal.EndInvoke(modPrinc.Principal.BeginInvoke(Function() modPrinc.Principal.Visible AndAlso Not Application.OpenForms.OfType(Of frmWelcome)().Any()))))
+                        Ui(Function() modPrinc.Principal.Visible AndAlso Not Application.OpenForms.OfType(Of frmWelcome)().Any()))
                         Thread.Sleep(200)
                     Loop
                 End If
